@@ -683,7 +683,7 @@ Public Class EmailContentProcessor
 
             Dim extractedTextFileName As String = $"ojmailtemp_{Path.GetFileNameWithoutExtension(filePath)}_extracted.txt"
             Dim extractedTextFilePath As String = GetUniqueFilePath(Path.Combine(outputFolder, extractedTextFileName))
-            IO.File.WriteAllText(extractedTextFilePath, extractedText)
+            System.IO.File.WriteAllText(extractedTextFilePath, extractedText)
             extractedTextFiles.Add(extractedTextFilePath)
 
             Console.WriteLine($"Extracted text from PDF and saved to: {extractedTextFilePath}")
@@ -738,7 +738,7 @@ Public Class EmailContentProcessor
                         SearchPattern(pattern, Path.GetFileName(filePath), pdfText, myFormInstance, patternsRef, True)
                     Next
                 Case ".txt", ".html", ".htm", ".mht"
-                    Dim content As String = IO.File.ReadAllText(filePath)
+                    Dim content As String = System.IO.File.ReadAllText(filePath)
                     For Each pattern In allPatterns
                         SearchPattern(pattern, Path.GetFileName(filePath), content, myFormInstance, patternsRef, True)
                     Next

@@ -27,7 +27,9 @@ Partial Public Class frmPesquisaN
     Public nstrHeaderText As String
 
     ''' <summary>
-    ''' Used when the saved paper type cannot be read, and as the second choice in UpdateComboBox.
+    ''' Always ticked and protected from unchecking; used when the saved paper type cannot be read,
+    ''' and as the second choice in UpdateComboBox. This text must match an entry from the manager
+    ''' list exactly, or no row starts checked and none is protected from unchecking.
     ''' </summary>
     Private Const DEFAULT_TIPO_PAPEL As String = "E-Mail - Recibos"
 
@@ -139,12 +141,12 @@ Partial Public Class frmPesquisaN
 
 
     ' Event handler for the selection change.
-    Private Sub LstResultsRef_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub LstResultsRef_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstResultsRef.SelectedIndexChanged
         If lstResultsRef.SelectedItem IsNot Nothing Then
             txtResultDetailsRef.Text = lstResultsRef.SelectedItem.ToString()
         End If
     End Sub
-    Private Sub LstResults_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub LstResults_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstResults.SelectedIndexChanged
         If lstResults.SelectedItem IsNot Nothing Then
             txtResultDetails.Text = lstResults.SelectedItem.ToString()
         End If
@@ -170,7 +172,7 @@ Partial Public Class frmPesquisaN
     'Main commands
     ''''''''''''''''''''''''''''''''
 
-    Private Sub btnExecute_Click(sender As Object, e As EventArgs)
+    Private Sub btnExecute_Click(sender As Object, e As EventArgs) Handles btnExecute.Click
         ' Capture input values
         nstrnuipc = txtResultDetails.Text
         nstrHeaderText = txtnstrHeaderText.Text
@@ -254,7 +256,7 @@ Partial Public Class frmPesquisaN
     ''' Same steps as btnExecute_Click, except that _executeFullAfterClose is set to True, which
     ''' makes the thread started by ExecuteAfterClose call Executefull.
     ''' </summary>
-    Private Sub btnExecutefull_Click(sender As Object, e As EventArgs)
+    Private Sub btnExecutefull_Click(sender As Object, e As EventArgs) Handles btnExecutefull.Click
         ' Capture input values
         nstrnuipc = txtResultDetails.Text
         nstrHeaderText = txtnstrHeaderText.Text
@@ -325,13 +327,13 @@ Partial Public Class frmPesquisaN
 
     Private Sub ExecuteAfterClose()
         ' Write the selected option to a file instead of modifying MainForm
-        Dim configPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "config")
-        Dim optionFilePath As String = IO.Path.Combine(configPath, "SelectedOption.txt")
-        If Not IO.Directory.Exists(configPath) Then IO.Directory.CreateDirectory(configPath)
+        Dim configPath As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "config")
+        Dim optionFilePath As String = System.IO.Path.Combine(configPath, "SelectedOption.txt")
+        If Not System.IO.Directory.Exists(configPath) Then System.IO.Directory.CreateDirectory(configPath)
         ' The file holds exactly the option name, e.g. "Email1", and FrmPesquisaN_Load matches it
         ' verbatim on the next open. When no option is chosen, the click handlers return before
         ' this method is reached.
-        IO.File.WriteAllText(optionFilePath, _selectedOption)
+        System.IO.File.WriteAllText(optionFilePath, _selectedOption)
 
         ' Simulate Ctrl+Shift+9 press to update the tab color after a short delay
         Dim ctrlShift9Thread As New Threading.Thread(Sub()
@@ -353,7 +355,7 @@ Partial Public Class frmPesquisaN
     End Sub
 
 
-    Private Sub BtnCopyResultDetailsf4_Click_1(sender As Object, e As EventArgs)
+    Private Sub BtnCopyResultDetailsf4_Click_1(sender As Object, e As EventArgs) Handles btnCopyResultDetailsf4.Click
         ' Clipboard.SetText throws on an empty string, so this check guards it. Syncscf4 runs only
         ' after the text is on the clipboard.
         If Not String.IsNullOrEmpty(txtResultDetails.Text) Then
@@ -362,25 +364,25 @@ Partial Public Class frmPesquisaN
         End If
     End Sub
 
-    Private Sub BtnCopyResultDetails_Click_1(sender As Object, e As EventArgs)
+    Private Sub BtnCopyResultDetails_Click_1(sender As Object, e As EventArgs) Handles btnCopyResultDetails.Click
         If Not String.IsNullOrEmpty(txtResultDetails.Text) Then
             Clipboard.SetText(txtResultDetails.Text)
             Syncscf12()
         End If
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs)
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         If Not String.IsNullOrEmpty(txtResultDetailsRef.Text) Then
             Clipboard.SetText(txtResultDetailsRef.Text)
             Syncscreferencia()
         End If
     End Sub
-    Private Sub BtnCopyResultDetails1_Click(sender As Object, e As EventArgs)
+    Private Sub BtnCopyResultDetails1_Click(sender As Object, e As EventArgs) Handles btnCopyResultDetails1.Click
         If Not String.IsNullOrEmpty(txtResultDetails.Text) Then
             Clipboard.SetText(txtResultDetails.Text)
         End If
     End Sub
-    Private Sub Button1_Click_1(sender As Object, e As EventArgs)
+    Private Sub Button1_Click_1(sender As Object, e As EventArgs) Handles Button1.Click
         If Not String.IsNullOrEmpty(txtResultDetailsRef.Text) Then
             Clipboard.SetText(txtResultDetailsRef.Text)
         End If
@@ -421,7 +423,7 @@ Partial Public Class frmPesquisaN
     ''' <summary>
     ''' Rebuilds the tree from scratch after the delete so it shows what is left in the folder.
     ''' </summary>
-    Private Sub Button3_Click(sender As Object, e As EventArgs)
+    Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         DeleteFolderContentsMain()
         FolderTreeView.Nodes.Clear()
         Dim folderPath As String = txtStrHeaderOutput.Text
@@ -454,15 +456,15 @@ Partial Public Class frmPesquisaN
         End Try
     End Sub
 
-    Private Sub FolderTreeView_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs)
+    Private Sub FolderTreeView_NodeMouseDoubleClick(sender As Object, e As TreeNodeMouseClickEventArgs) Handles FolderTreeView.NodeMouseDoubleClick
         ' Node text is the bare file name. For the root node it is the full folder path, which
         ' Path.Combine returns unchanged, and File.Exists is False for a folder, so
         ' double-clicking the root does nothing.
-        Dim filePath As String = IO.Path.Combine(txtStrHeaderOutput.Text, e.Node.Text)
+        Dim filePath As String = System.IO.Path.Combine(txtStrHeaderOutput.Text, e.Node.Text)
         If System.IO.File.Exists(filePath) Then
             ' The associated program opens a copy in the temp folder, overwriting any earlier copy
             ' with the same name.
-            Dim tempFilePath As String = IO.Path.Combine(IO.Path.GetTempPath(), e.Node.Text)
+            Dim tempFilePath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), e.Node.Text)
             System.IO.File.Copy(filePath, tempFilePath, True)
             Process.Start(tempFilePath)
         End If
@@ -505,17 +507,17 @@ Partial Public Class frmPesquisaN
             End If
 
             ' Load the selected option from file
-            Dim configPath As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "config")
-            Dim optionFilePath As String = IO.Path.Combine(configPath, "SelectedOption.txt")
+            Dim configPath As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "config")
+            Dim optionFilePath As String = System.IO.Path.Combine(configPath, "SelectedOption.txt")
             ' The config folder is created here because the required-folder loop below runs too
             ' late for this write.
-            If Not IO.File.Exists(optionFilePath) Then
-                IO.Directory.CreateDirectory(configPath)
-                IO.File.WriteAllText(optionFilePath, "DontPrint") ' Set default option if file not found
+            If Not System.IO.File.Exists(optionFilePath) Then
+                System.IO.Directory.CreateDirectory(configPath)
+                System.IO.File.WriteAllText(optionFilePath, "DontPrint") ' Set default option if file not found
             End If
             ' The value is compared verbatim, with no trimming. Any other content, e.g. a name
             ' followed by a line break, selects DontPrint.
-            Dim selectedOption As String = IO.File.ReadAllText(optionFilePath)
+            Dim selectedOption As String = System.IO.File.ReadAllText(optionFilePath)
             Select Case selectedOption
                 Case "Print"
                     rdoPrint.Checked = True
@@ -567,7 +569,7 @@ Partial Public Class frmPesquisaN
                       ex.Message, "Access Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             LogError($"Access denied error during form load: {ex.Message}")
             Me.Close()
-        Catch ex As IO.IOException
+        Catch ex As System.IO.IOException
             MessageBox.Show("Error accessing required files or folders." + vbCrLf + vbCrLf +
                       ex.Message, "File Access Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             LogError($"IO error during form load: {ex.Message}")
@@ -583,7 +585,7 @@ Partial Public Class frmPesquisaN
     '''''''''''''''''''''''''''''''
     'DetecçãoReferenciadeSaida
     '''''''''''''''''''''''''''''''
-    Private Sub BtnSaveRef_Click(sender As Object, e As EventArgs)
+    Private Sub BtnSaveRef_Click(sender As Object, e As EventArgs) Handles btnSaveRef.Click
 
         Try
             Dim filePath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "config", "regex_ref.txt")
@@ -639,7 +641,7 @@ Partial Public Class frmPesquisaN
     ''' <summary>
     ''' Runs on every edit, so the whole text is rescanned on each keystroke.
     ''' </summary>
-    Private Sub RtbRef_TextChanged(sender As Object, e As EventArgs)
+    Private Sub RtbRef_TextChanged(sender As Object, e As EventArgs) Handles rtbRef.TextChanged
         HighlightRegexSyntax(rtbRef)
     End Sub
 
@@ -662,72 +664,72 @@ Partial Public Class frmPesquisaN
         fileProcessor = New FileProcessor(Me, AddressOf GetCurrentHeaderInfo)
     End Sub
 
-    Private Sub chkEnableHeader_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkEnableHeader_CheckedChanged(sender As Object, e As EventArgs) Handles chkEnableHeader.CheckedChanged
         UpdateHeaderInfo()
     End Sub
-    Private Sub chkDisplayUnidadeComarca_CheckedChanged(sender As Object, e As EventArgs)
-        UpdateHeaderInfo()
-    End Sub
-
-    Private Sub chkDisplayUnidadeNucleo_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkDisplayUnidadeComarca_CheckedChanged(sender As Object, e As EventArgs) Handles chkDisplayUnidadeComarca.CheckedChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub chkDisplayUnidadeseccao_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkDisplayUnidadeNucleo_CheckedChanged(sender As Object, e As EventArgs) Handles chkDisplayUnidadeNucleo.CheckedChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub chkDisplayUserName_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkDisplayUnidadeseccao_CheckedChanged(sender As Object, e As EventArgs) Handles chkDisplayUnidadeseccao.CheckedChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub chkDisplayDataRegisto_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkDisplayUserName_CheckedChanged(sender As Object, e As EventArgs) Handles chkDisplayUserName.CheckedChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub chkDisplayNuipcText_CheckedChanged(sender As Object, e As EventArgs)
-        UpdateHeaderInfo()
-    End Sub
-    Private Sub chkDisplayReferencia_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkDisplayDataRegisto_CheckedChanged(sender As Object, e As EventArgs) Handles chkDisplayDataRegisto.CheckedChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtStrHeaderUnidadeComarca_TextChanged(sender As Object, e As EventArgs)
+    Private Sub chkDisplayNuipcText_CheckedChanged(sender As Object, e As EventArgs) Handles chkDisplayNuipcText.CheckedChanged
+        UpdateHeaderInfo()
+    End Sub
+    Private Sub chkDisplayReferencia_CheckedChanged(sender As Object, e As EventArgs) Handles chkDisplayReferencia.CheckedChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtStrHeaderUnidadeNucleo_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtStrHeaderUnidadeComarca_TextChanged(sender As Object, e As EventArgs) Handles txtStrHeaderUnidadeComarca.TextChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtStrHeaderUnidadeseccao_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtStrHeaderUnidadeNucleo_TextChanged(sender As Object, e As EventArgs) Handles txtStrHeaderUnidadeNucleo.TextChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtAreaProcessual_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtStrHeaderUnidadeseccao_TextChanged(sender As Object, e As EventArgs) Handles txtStrHeaderUnidadeseccao.TextChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtApresentante_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtAreaProcessual_TextChanged(sender As Object, e As EventArgs) Handles txtAreaProcessual.TextChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtMagistrado_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtApresentante_TextChanged(sender As Object, e As EventArgs) Handles txtApresentante.TextChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtUnidadeOrganica_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtMagistrado_TextChanged(sender As Object, e As EventArgs) Handles txtMagistrado.TextChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtObservacoes_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtUnidadeOrganica_TextChanged(sender As Object, e As EventArgs) Handles txtUnidadeOrganica.TextChanged
         UpdateHeaderInfo()
     End Sub
 
-    Private Sub txtResultDetails_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtObservacoes_TextChanged(sender As Object, e As EventArgs) Handles txtObservacoes.TextChanged
         UpdateHeaderInfo()
     End Sub
-    Private Sub txtnstrHeaderText_TextChanged(sender As Object, e As EventArgs)
+
+    Private Sub txtResultDetails_TextChanged(sender As Object, e As EventArgs) Handles txtResultDetails.TextChanged
+        UpdateHeaderInfo()
+    End Sub
+    Private Sub txtnstrHeaderText_TextChanged(sender As Object, e As EventArgs) Handles txtnstrHeaderText.TextChanged
         UpdateHeaderInfo()
     End Sub
 
@@ -754,7 +756,7 @@ Partial Public Class frmPesquisaN
 
 
     ''''''''''''digi config'''''''
-    Private Sub btnDigiAdd_Click(sender As Object, e As EventArgs)
+    Private Sub btnDigiAdd_Click(sender As Object, e As EventArgs) Handles btnDigiAdd.Click
         ' Whitespace-only input is rejected, but other text is added untrimmed and may repeat an
         ' existing entry. A copy of a default item is added now and dropped on the next
         ' LoadDigiConfig.
@@ -766,7 +768,7 @@ Partial Public Class frmPesquisaN
         End If
     End Sub
 
-    Private Sub btnDigiDelete_Click(sender As Object, e As EventArgs)
+    Private Sub btnDigiDelete_Click(sender As Object, e As EventArgs) Handles btnDigiDelete.Click
         If lstDigiConfig.SelectedIndex <> -1 Then
             ' Check if selected item is in DefaultItems
             If DEFAULT_ITEMS.Contains(lstDigiConfig.SelectedItem.ToString()) Then
@@ -812,6 +814,31 @@ Partial Public Class frmPesquisaN
 
         Catch ex As Exception
             LogError($"Error loading digi config: {ex.Message}")
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Refills cboDigiType with the digitalization texts, keeping the current choice while it is
+    ''' still listed.
+    ''' </summary>
+    Private Sub UpdateDigiComboBox()
+        Dim currentChoice As String = cboDigiType.Text
+        cboDigiType.Items.Clear()
+        For Each item In lstDigiConfig.Items
+            cboDigiType.Items.Add(item)
+        Next
+        cboDigiType.SelectedItem = If(cboDigiType.Items.Contains(currentChoice), currentChoice, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Writes the digitalization texts to the file LoadDigiConfig reads.
+    ''' </summary>
+    Private Sub SaveDigiConfig()
+        Try
+            Dim configPath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "config", "digi_config.txt")
+            File.WriteAllLines(configPath, lstDigiConfig.Items.Cast(Of Object).Select(Function(item) item.ToString()))
+        Catch ex As Exception
+            LogError($"Error saving digi config: {ex.Message}")
         End Try
     End Sub
 

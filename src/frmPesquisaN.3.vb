@@ -56,7 +56,54 @@ Partial Public Class frmPesquisaN
         End Try
     End Function
 
-    Private Async Sub Btnsync_Click(sender As Object, e As EventArgs)
+    ''' <summary>
+    ''' Reads the clipboard on the UI thread, which owns it.
+    ''' </summary>
+    Private Function GetClipboardTextAsync() As Task(Of String)
+        Dim clipboardText As String = ""
+        InvokeOnMainThread(Sub() clipboardText = Clipboard.GetText())
+        Return Task.FromResult(clipboardText)
+    End Function
+
+    ' The sync programs put the clipboard text into the client application's fields.
+    Private Sub Syncscf12()
+        Process.Start(New ProcessStartInfo(GetScriptPath("syncSCnuipc.exe")) With {.UseShellExecute = False})
+    End Sub
+
+    Private Sub Syncscf4()
+        Process.Start(New ProcessStartInfo(GetScriptPath("syncSCnuipcF4.exe")) With {.UseShellExecute = False})
+    End Sub
+
+    Private Sub Syncscreferencia()
+        Process.Start(New ProcessStartInfo(GetScriptPath("syncSCreferencia.exe")) With {.UseShellExecute = False})
+    End Sub
+
+    ''' <summary>
+    ''' Uploads the merged PDF, whose name is on the clipboard, into the client application. It runs
+    ''' on a worker thread after the form has closed, so it touches no control; the timeout is above
+    ''' the 7.5 s of pauses in the script.
+    ''' </summary>
+    Private Sub Executefull()
+        Try
+            AhkScripts.ExecuteScriptAsync(AhkScripts.UploadPdf, 15000).Wait()
+        Catch ex As Exception
+            LogError(ex.ToString())
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows the PDF through a viewer page in the temp folder; OnPdfDisplayCompleted removes the
+    ''' page and the display copy once the navigation has completed.
+    ''' </summary>
+    Private Async Function DisplayPDFInWebView2(pdfPath As String) As Task
+        Await WebView2_1.EnsureCoreWebView2Async()
+        Dim viewerPath As String = Path.Combine(Path.GetTempPath(), "pdfviewer.html")
+        File.WriteAllText(viewerPath, $"<!DOCTYPE html><html><body style=""margin:0""><embed src=""{New Uri(pdfPath).AbsoluteUri}"" type=""application/pdf"" width=""100%"" height=""100%""></body></html>")
+        AddHandler WebView2_1.CoreWebView2.NavigationCompleted, AddressOf OnPdfDisplayCompleted
+        WebView2_1.CoreWebView2.Navigate(New Uri(viewerPath).AbsoluteUri)
+    End Function
+
+    Private Async Sub Btnsync_Click(sender As Object, e As EventArgs) Handles btnsync.Click
         Try
             ' Both buttons stay disabled while the scripts drive the application, and Finally
             ' turns them back on even after an error.
@@ -95,7 +142,7 @@ Partial Public Class frmPesquisaN
             btnExecute.Enabled = True
         End Try
     End Sub
-    Private Async Sub btnLocalFolder_Click(sender As Object, e As EventArgs)
+    Private Async Sub btnLocalFolder_Click(sender As Object, e As EventArgs) Handles btnLocalFolder.Click
         Dim openFileDialog As New OpenFileDialog()
         openFileDialog.Filter = "Ficheiros PDF (*.pdf)|*.pdf"
         openFileDialog.Title = "Selecionar um Ficheiro PDF"

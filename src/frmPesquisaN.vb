@@ -1,7 +1,7 @@
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Windows.Forms.DataFormats
-Imports DrataRel.frmPrincipal
+Imports DrataRel.MainForm
 Imports Microsoft.Web.WebView2.WinForms
 Imports Microsoft.Web.WebView2.Core
 
@@ -289,23 +289,22 @@ Partial Public Class frmPesquisaN
         Catch ex As Exception
             MsgBox($"erro {ex.Message}")
         End Try
+    End Sub
 
-        ' Close the form
+
+    Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
+        ' Save configuration values to the ini file, then close the form. The close is here and
+        ' not in SaveConfiguration, which the constructor also calls on first run.
+        SaveConfiguration()
         Me.Close()
     End Sub
 
-
-    Private Sub BtnSave_Click(sender As Object, e As EventArgs)
-        ' Save configuration values to the ini file
-        SaveConfiguration()
-    End Sub
-
-    Private Sub Creditos_Click(sender As Object, e As EventArgs)
+    Private Sub Creditos_Click(sender As Object, e As EventArgs) Handles creditos.Click
         Process.Start("https://software.example/Downloads/")
     End Sub
 
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs)
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnPasteFromClipboard.Click
 
         ' Verifica se a área de transferência possui texto
         If Clipboard.ContainsText() Then
@@ -320,7 +319,7 @@ Partial Public Class frmPesquisaN
         End If
     End Sub
 
-    Private Sub LstResults_Click(sender As Object, e As EventArgs)
+    Private Sub LstResults_Click(sender As Object, e As EventArgs) Handles lstResults.Click
         If lstResults.SelectedIndex >= 0 Then
             ' Get the selected item text
             Dim selectedText As String = lstResults.Items(lstResults.SelectedIndex).ToString()
@@ -340,7 +339,7 @@ Partial Public Class frmPesquisaN
         End If
     End Sub
 
-    Private Sub BtnPasteFromClipboard1_Click(sender As Object, e As EventArgs)
+    Private Sub BtnPasteFromClipboard1_Click(sender As Object, e As EventArgs) Handles btnPasteFromClipboard1.Click
         ' Check if the clipboard contains text
         If Clipboard.ContainsText() Then
             ' Get the text from the clipboard
@@ -354,14 +353,14 @@ Partial Public Class frmPesquisaN
         End If
     End Sub
 
-    Private Sub Button4_Click(sender As Object, e As EventArgs)
+    Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
         Me.Close()
     End Sub
 
     ''' <summary>
     ''' Any change to the address re-evaluates which output options are allowed.
     ''' </summary>
-    Private Sub txtstrGroupEmail_TextChanged(sender As Object, e As EventArgs)
+    Private Sub txtstrGroupEmail_TextChanged(sender As Object, e As EventArgs) Handles txtstrGroupEmail.TextChanged
         UpdateHeaderInfo()
         UpdateRadioButtonsState()
     End Sub
@@ -399,23 +398,23 @@ Partial Public Class frmPesquisaN
         rdoDigitalizacao.BackColor = If(rdoDigitalizacao.Checked, Color.LightGreen, SystemColors.Control)
     End Sub
 
-    Private Sub rdoPrint_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoPrint_CheckedChanged(sender As Object, e As EventArgs) Handles rdoPrint.CheckedChanged
         UpdateRadioButtonsState()
     End Sub
 
-    Private Sub rdoEmail_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoEmail_CheckedChanged(sender As Object, e As EventArgs) Handles rdoEmail.CheckedChanged
         UpdateRadioButtonsState()
     End Sub
 
-    Private Sub rdoEmail1_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoEmail1_CheckedChanged(sender As Object, e As EventArgs) Handles rdoEmail1.CheckedChanged
         UpdateRadioButtonsState()
     End Sub
 
-    Private Sub rdoDontPrint_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoDontPrint_CheckedChanged(sender As Object, e As EventArgs) Handles rdoDontPrint.CheckedChanged
         UpdateRadioButtonsState()
     End Sub
 
-    Private Sub rdoDigitalizacao_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rdoDigitalizacao_CheckedChanged(sender As Object, e As EventArgs) Handles rdoDigitalizacao.CheckedChanged
         UpdateRadioButtonsState()
     End Sub
 
@@ -424,11 +423,6 @@ Partial Public Class frmPesquisaN
     Private tipoPapelConfig As TipoPapelConfig
     Private lastUsedConfigPath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments),
                                                       "OJTools", "ExportarEmails", "config", "lastused_tipopapel.txt")
-    ''' <summary>
-    ''' This text must match an entry from the manager list exactly, or no row starts checked and
-    ''' none is protected from unchecking.
-    ''' </summary>
-    Private Const DEFAULT_TIPO_PAPEL As String = "Existe Suporte Fisico"
     ''' <summary>
     ''' These seed lstDigiConfig each time the checklist is initialised, replacing any earlier
     ''' items.

@@ -1,0 +1,1 @@
+; Placeholder for the UIA.ahk AutoHotkey library: the AutoHotkey stand-in (Hosts) reads the scripts itself.
