@@ -142,7 +142,7 @@ Namespace iText.Kernel.Pdf
         Private ReadOnly output As Stream
 
         Public Sub New(filename As String)
-            fileName = filename
+            Me.fileName = filename
         End Sub
 
         Public Sub New(os As Stream)
@@ -210,7 +210,7 @@ Namespace iText.Kernel.Pdf
             If from.IsEncrypted Then
                 Throw New iText.Kernel.Exceptions.BadPasswordException("PdfReader is not opened with owner password")
             End If
-            Return New PdfPage(Me, builder.AddPage(from, pageNumber))
+            Return New PdfPage(Me, builder.AddPage(from, pageNumber), from.GetPage(pageNumber))
         End Function
 
         Friend Function NewPage(size As iText.Kernel.Geom.PageSize) As PdfPage
@@ -279,9 +279,10 @@ Namespace iText.Kernel.Pdf
             Me.Source = source
         End Sub
 
-        Friend Sub New(document As PdfDocument, builder As PdfPageBuilder)
+        Friend Sub New(document As PdfDocument, builder As PdfPageBuilder, Optional source As Pig.Content.Page = Nothing)
             Me.Document = document
             Me.Builder = builder
+            Me.Source = source
         End Sub
 
         Friend ReadOnly Property Number As Integer
@@ -295,7 +296,7 @@ Namespace iText.Kernel.Pdf
         End Function
 
         Public Function GetPageSize() As iText.Kernel.Geom.Rectangle
-            If Builder IsNot Nothing Then
+            If Source Is Nothing Then
                 Return New iText.Kernel.Geom.Rectangle(0, 0, CSng(Builder.PageSize.Width), CSng(Builder.PageSize.Height))
             End If
             Return New iText.Kernel.Geom.Rectangle(0, 0, CSng(Source.Width), CSng(Source.Height))
