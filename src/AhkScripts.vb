@@ -706,11 +706,11 @@ try {
             Using scriptProcess = Process.Start(startInfo)
                 Using cts = New CancellationTokenSource(timeoutMs)
                     Try
-                        ' The token passed to Task.Run is the only link to the timeout; if it
-                        ' fires, the OperationCanceledException lands in the handler below, and
-                        ' the process is killed only if it is still running.
+                        ' The wait ends at the timeout too; the OperationCanceledException then
+                        ' lands in the handler below, and the process is killed only if it is
+                        ' still running.
                         Await Task.Run(Function()
-                                           scriptProcess.WaitForExit()
+                                           If Not scriptProcess.WaitForExit(timeoutMs) Then Throw New OperationCanceledException(cts.Token)
                                            Return True
                                        End Function, cts.Token)
                     Catch ex As OperationCanceledException

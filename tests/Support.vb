@@ -46,27 +46,45 @@ Public Module Support
         Return Path.Combine({Home, "OJTools"}.Concat(parts).ToArray())
     End Function
 
-    Public Sub RunUi(body As Action)
-        Dim failure As ExceptionDispatchInfo = Nothing
+    ''' <summary>
+    ''' One UI thread for the whole run, as the program has one: Mono serves the clipboard from the
+    ''' thread that first used it.
+    ''' </summary>
+    Private ReadOnly uiWork As New Concurrent.BlockingCollection(Of Action)
+    Private ReadOnly uiThread As Thread = StartUiThread()
+
+    Private Function StartUiThread() As Thread
         Dim ui As New Thread(Sub()
                                  SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
                                  Dim closer As New System.Windows.Forms.Timer With {.Interval = 50}
                                  AddHandler closer.Tick, AddressOf AnswerMessageBoxes
                                  closer.Start()
-                                 Try
-                                     body()
-                                 Catch ex As Exception
-                                     failure = ExceptionDispatchInfo.Capture(ex)
-                                 Finally
-                                     closer.Stop()
-                                     For Each form In Application.OpenForms.Cast(Of Form).ToList()
-                                         form.Dispose()
-                                     Next
-                                 End Try
-                             End Sub)
+                                 For Each work In uiWork.GetConsumingEnumerable()
+                                     work()
+                                 Next
+                             End Sub) With {.IsBackground = True}
         ui.SetApartmentState(ApartmentState.STA)
         ui.Start()
-        ui.Join()
+        Return ui
+    End Function
+
+    Public Sub RunUi(body As Action)
+        Dim failure As ExceptionDispatchInfo = Nothing
+        Using done As New ManualResetEventSlim()
+            uiWork.Add(Sub()
+                           Try
+                               body()
+                           Catch ex As Exception
+                               failure = ExceptionDispatchInfo.Capture(ex)
+                           Finally
+                               For Each form In Application.OpenForms.Cast(Of Form).ToList()
+                                   form.Dispose()
+                               Next
+                               done.Set()
+                           End Try
+                       End Sub)
+            done.Wait()
+        End Using
         failure?.Throw()
     End Sub
 

@@ -75,6 +75,8 @@ Module Hosts
     ''' file it appends to, or the upload.
     ''' </summary>
     Function RunScript(script As String) As Integer
+        ' The script's pauses come first, so a script stopped before its end has done nothing.
+        Threading.Thread.Sleep(Regex.Matches(script, "Sleep\((\d+)\)").Cast(Of Match).Sum(Function(m) Integer.Parse(m.Groups(1).Value)))
         Dim statusFile = Regex.Match(script, "FileAppend\([^,]+, A_MyDocuments \. ""([^""]+)""\)")
         Dim paths = Regex.Matches(script, "GetTextFromControl1?\(""Secção Central"", ""([\d,]+)""\)").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
         Dim setControl = Regex.Match(script, "ControlGetHwnd\(""(\w+)""")
