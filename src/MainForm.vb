@@ -73,9 +73,10 @@ Public Class MainForm
                    Dim page = TabControl.TabPages.Cast(Of TabPage).FirstOrDefault(Function(p) p.Text = tabName)
                    If page Is Nothing Then Return
                    TabControl.SelectedTab = page
-                   Activate()
-                   TabControl.Focus()
-                   SendKeys.SendWait("^+9")
+                   ' The key goes straight to the shortcut handling, so it does not depend on which
+                   ' window has the keyboard focus at that moment.
+                   Dim keyDown = Message.Create(page.Handle, &H100, New IntPtr(Keys.D9), IntPtr.Zero)
+                   ProcessCmdKey(keyDown, Keys.Control Or Keys.Shift Or Keys.D9)
                End Sub)
     End Sub
 

@@ -40,6 +40,7 @@ Public Module Support
         End If
         Messages.Clear()
         Answer = DialogResult.OK
+        FileToOpen = Nothing
     End Sub
 
     Public Function OJPath(ParamArray parts As String()) As String
@@ -88,13 +89,34 @@ Public Module Support
         failure?.Throw()
     End Sub
 
+    ''' <summary>The file the next open-file dialog picks, as the user would type it.</summary>
+    Public FileToOpen As String
+
     Private Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
+        For Each dialog In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible AndAlso f.GetType().Name <> "MessageBoxForm").ToList()
+            Dim controls = AllControls(dialog).ToList()
+            Dim openButton = controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Open")
+            Dim nameBox = controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("*"))
+            If openButton Is Nothing OrElse nameBox Is Nothing OrElse FileToOpen Is Nothing Then Continue For
+            nameBox.Text = FileToOpen
+            FileToOpen = Nothing
+            openButton.PerformClick()
+        Next
         For Each box In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible).ToList()
             Dim textField = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             Messages.Add(If(textField?.GetValue(box), box.Text).ToString())
             box.DialogResult = Answer
         Next
     End Sub
+
+    Private Iterator Function AllControls(parent As Control) As IEnumerable(Of Control)
+        For Each child As Control In parent.Controls
+            Yield child
+            For Each grandChild In AllControls(child)
+                Yield grandChild
+            Next
+        Next
+    End Function
 
     ''' <summary>Pumps the UI thread until the condition holds.</summary>
     Public Sub WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 30)

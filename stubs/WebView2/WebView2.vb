@@ -1,7 +1,7 @@
 ' Stand-in for the WebView2 browser control (Microsoft.Web.WebView2.WinForms and .Core): the served
 ' package needs the Edge runtime and user32, which Mono lacks. It renders no page: it paints the
-' address it shows, and raises NavigationCompleted after each navigation, IsSuccess when the target
-' exists.
+' address it shows (and of a local page, the addresses the page embeds), and raises
+' NavigationCompleted after each navigation, IsSuccess when the target exists.
 Imports System.ComponentModel
 
 Namespace Microsoft.Web.WebView2.Core
@@ -17,6 +17,7 @@ Namespace Microsoft.Web.WebView2.Core
     Public Class CoreWebView2
         Private ReadOnly host As Control
         Public ReadOnly Property Source As String = "about:blank"
+        Friend Shown As String = ""
         Public Event NavigationCompleted As EventHandler(Of CoreWebView2NavigationCompletedEventArgs)
 
         Friend Sub New(host As Control)
@@ -28,6 +29,12 @@ Namespace Microsoft.Web.WebView2.Core
             host.Invalidate()
             Dim target As New Uri(uri)
             Dim exists = Not target.IsFile OrElse IO.File.Exists(target.LocalPath)
+            Shown = uri
+            If exists AndAlso target.IsFile Then
+                For Each embedded As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(IO.File.ReadAllText(target.LocalPath), "src=""([^""]+)""")
+                    Shown &= Environment.NewLine & embedded.Groups(1).Value
+                Next
+            End If
             host.BeginInvoke(New Action(Sub() RaiseEvent NavigationCompleted(Me, New CoreWebView2NavigationCompletedEventArgs(exists))))
         End Sub
     End Class
@@ -51,7 +58,7 @@ Namespace Microsoft.Web.WebView2.WinForms
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             e.Graphics.Clear(DefaultBackgroundColor)
-            Dim address = If(_CoreWebView2 Is Nothing, "", _CoreWebView2.Source)
+            Dim address = If(_CoreWebView2 Is Nothing, "", _CoreWebView2.Shown)
             TextRenderer.DrawText(e.Graphics, address, Font, ClientRectangle, Color.Black, TextFormatFlags.WordBreak)
         End Sub
 
