@@ -1,5 +1,6 @@
 ' Stand-in for Microsoft.Office.Interop.Excel: no Excel runs here. A workbook is a grid of cell
 ' texts per sheet; the range operations DrataRel calls work on that grid.
+Imports System.Runtime.InteropServices
 Imports Microsoft.Office.Core
 
 Namespace Microsoft.Office.Interop.Excel
@@ -41,16 +42,58 @@ Namespace Microsoft.Office.Interop.Excel
             Me.app = app
         End Sub
 
+        ''' <summary>Reads every sheet's cell texts with the served package ExcelDataReader (.xlsx, .xls).</summary>
         Public Function Open(Filename As String, Optional UpdateLinks As Object = Nothing, Optional [ReadOnly] As Object = Nothing) As Workbook
-            Throw New NotImplementedException("Excel stand-in: opening workbooks")
+            Dim book As New Workbook()
+            Using stream = File.Open(Filename, FileMode.Open, FileAccess.Read), reader = ExcelDataReader.ExcelReaderFactory.CreateReader(stream)
+                Do
+                    Dim sheet As New Worksheet(app, reader.Name)
+                    Dim row = 0
+                    While reader.Read()
+                        row += 1
+                        For column = 0 To reader.FieldCount - 1
+                            Dim value = reader.GetValue(column)
+                            If value IsNot Nothing AndAlso value.ToString() <> "" Then sheet.Values((row, column + 1)) = value.ToString()
+                        Next
+                    End While
+                    book.Worksheets.Add(sheet)
+                Loop While reader.NextResult()
+            End Using
+            Return book
         End Function
     End Class
 
     Public Class Workbook
         Public ReadOnly Property Worksheets As New List(Of Worksheet)
 
+        ''' <summary>
+        ''' Each sheet's print area as a table one page wide, landscape or portrait as its page setup
+        ''' says; sheets with nothing in their print area are left out.
+        ''' </summary>
         Public Sub ExportAsFixedFormat(Type As XlFixedFormatType, Filename As String)
-            Throw New NotImplementedException("Excel stand-in: PDF export")
+            Dim printed = Worksheets.Select(Function(s) (Sheet:=s, Area:=s.Range(s.PageSetup.PrintArea.Split(":"c)(0), s.PageSetup.PrintArea.Split(":"c).Last()))).
+                Where(Function(x) x.Area.Texts().Any()).ToList()
+            If printed.Count = 0 Then Throw New COMException("Excel: nothing to print in the selected sheets.")
+            Dim font = iText.Kernel.Font.PdfFontFactory.CreateFont("Helvetica")
+            Using pdf As New iText.Kernel.Pdf.PdfDocument(New iText.Kernel.Pdf.PdfWriter(Filename))
+                For Each item In printed
+                    Dim setup = item.Sheet.PageSetup
+                    Dim size = If(setup.Orientation = XlPageOrientation.xlLandscape, iText.Kernel.Geom.PageSize.A4.Rotate(), iText.Kernel.Geom.PageSize.A4)
+                    Dim document As New iText.Layout.Document(pdf, size)
+                    document.SetMargins(CSng(setup.TopMargin), CSng(setup.RightMargin), CSng(setup.BottomMargin), CSng(setup.LeftMargin))
+                    Dim area = item.Area
+                    Dim columns = area.LastColumn - area.Column + 1
+                    Dim texts = Enumerable.Range(area.Row, area.LastRow - area.Row + 1).SelectMany(Function(r) Enumerable.Range(area.Column, columns).Select(Function(c) item.Sheet.Value(r, c))).ToList()
+                    ' One page wide: the widest text of each column decides the size, 10 points at most.
+                    Dim needed = Enumerable.Range(0, columns).Sum(Function(c) texts.Where(Function(t, i) i Mod columns = c).Max(Function(t) font.GetWidth(t, 10)) + 8)
+                    Dim fontSize = Math.Max(4, Math.Min(10, 10 * document.GetPageEffectiveArea(size).GetWidth() / Math.Max(needed, 1)))
+                    Dim table As New iText.Layout.Element.Table(iText.Layout.Properties.UnitValue.CreatePercentArray(columns))
+                    For Each cellText In texts
+                        table.AddCell(New iText.Layout.Element.Cell().Add(New iText.Layout.Element.Paragraph(cellText).SetFont(font).SetFontSize(fontSize)))
+                    Next
+                    document.Add(table)
+                Next
+            End Using
         End Sub
     End Class
 

@@ -24,8 +24,33 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class [NameSpace]
+        ''' <summary>Opens a .msg file through the served package MsgReader.</summary>
         Public Function OpenSharedItem(Path As String) As Object
-            Throw New NotImplementedException("Outlook stand-in: opening .msg files")
+            Using message As New MsgReader.Outlook.Storage.Message(Path, FileAccess.Read)
+                Dim item As New MailItem() With {
+                    .Subject = If(message.Subject, ""),
+                    .SenderName = If(message.Sender?.DisplayName, ""),
+                    .SenderEmailAddress = If(message.Sender?.Email, ""),
+                    .To = message.GetEmailRecipients(MsgReader.Outlook.RecipientType.To, False, False),
+                    .SentOn = If(message.SentOn?.LocalDateTime, Date.MinValue),
+                    .Body = If(message.BodyText, ""),
+                    .HTMLBody = If(message.BodyHtml, "")
+                }
+                item.BodyFormat = If(item.HTMLBody <> "", OlBodyFormat.olFormatHTML, OlBodyFormat.olFormatPlain)
+                For Each part In message.Attachments
+                    If TypeOf part Is MsgReader.Outlook.Storage.Attachment Then
+                        Dim file = DirectCast(part, MsgReader.Outlook.Storage.Attachment)
+                        item.Attachments.Items.Add(New Attachment(file.FileName, file.Data))
+                    ElseIf TypeOf part Is MsgReader.Outlook.Storage.Message Then
+                        Dim embedded = DirectCast(part, MsgReader.Outlook.Storage.Message)
+                        Using data As New MemoryStream()
+                            embedded.Save(data)
+                            item.Attachments.Items.Add(New Attachment(If(embedded.FileName, "message.msg"), data.ToArray()))
+                        End Using
+                    End If
+                Next
+                Return item
+            End Using
         End Function
     End Class
 
@@ -40,8 +65,22 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property [To] As String = ""
         Public ReadOnly Property Attachments As New Attachments()
 
+        ''' <summary>Writes the message as an .eml into Documents/OJTools/Outlook/Sent; nothing leaves the machine.</summary>
         Public Sub Send()
-            Throw New NotImplementedException("Outlook stand-in: sending")
+            Dim message As New MimeKit.MimeMessage()
+            message.From.Add(New MimeKit.MailboxAddress(Environment.UserName, Environment.UserName & "@localhost"))
+            For Each address In [To].Split(";"c).Select(Function(a) a.Trim()).Where(Function(a) a <> "")
+                message.To.Add(MimeKit.MailboxAddress.Parse(address))
+            Next
+            message.Subject = Subject
+            Dim body As New MimeKit.BodyBuilder With {.TextBody = Me.Body}
+            For Each attachment In Attachments.Items
+                body.Attachments.Add(attachment.FileName, attachment.Data)
+            Next
+            message.Body = body.ToMessageBody()
+            Dim sent = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "Outlook", "Sent")
+            Directory.CreateDirectory(sent)
+            message.WriteTo(System.IO.Path.Combine(sent, $"{DateTime.Now:yyyyMMdd-HHmmss}-{Guid.NewGuid():N}.eml"))
         End Sub
     End Class
 

@@ -1,5 +1,8 @@
 ' Stand-in for Microsoft.Office.Interop.Word: no Word runs here. A document is its body text, the
 ' text of its first-page header and its pictures; the members DrataRel calls work on that.
+Imports System.IO.Compression
+Imports System.Runtime.InteropServices
+Imports System.Xml.Linq
 Imports Microsoft.Office.Core
 
 Namespace Microsoft.Office.Interop.Word
@@ -95,19 +98,121 @@ Namespace Microsoft.Office.Interop.Word
         End Property
 
         Friend Shared Function Load(fileName As String) As Document
-            Throw New NotImplementedException("Word stand-in: opening documents")
+            If Not File.Exists(fileName) Then Throw New FileNotFoundException($"Word could not find the file {fileName}", fileName)
+            Dim document As New Document(fileName)
+            Select Case Path.GetExtension(fileName).ToLowerInvariant()
+                Case ".docx", ".docm", ".dotx", ".dotm"
+                    Using package = ZipFile.OpenRead(fileName)
+                        Dim body = OfficeFiles.XmlPart(package, "word/document.xml")
+                        document.Content.Text = String.Join(vbCr, body.Descendants(OfficeFiles.WordML + "p").
+                            Select(Function(p) String.Concat(p.Descendants().Where(Function(e) e.Name = OfficeFiles.WordML + "t" OrElse e.Name = OfficeFiles.WordML + "tab").
+                                Select(Function(e) If(e.Name = OfficeFiles.WordML + "tab", vbTab, e.Value)))))
+                        For Each mediaEntry In package.Entries.Where(Function(e) e.FullName.StartsWith("word/media/"))
+                            document.AddPictureBytes(OfficeFiles.Bytes(mediaEntry))
+                        Next
+                    End Using
+                Case ".html", ".htm"
+                    document.Content.Text = OfficeFiles.HtmlToText(File.ReadAllText(fileName))
+                Case ".txt", ".xml"
+                    document.Content.Text = File.ReadAllText(fileName)
+                Case ".rtf"
+                    document.Content.Text = OfficeFiles.RtfToText(File.ReadAllText(fileName))
+                Case ".eml", ".mht", ".mhtml"
+                    document.LoadMime(fileName, Path.GetExtension(fileName).ToLowerInvariant() = ".eml")
+                Case Else
+                    ' A file of MIME headers (a saved mail under another name) opens as mail too.
+                    Dim start = File.ReadLines(fileName).Take(20).ToList()
+                    If Not start.Any(Function(l) l.StartsWith("MIME-Version:", StringComparison.OrdinalIgnoreCase)) Then
+                        Throw New COMException($"Word cannot open {fileName}: the file format is not supported by this stand-in.")
+                    End If
+                    document.LoadMime(fileName, False)
+            End Select
+            Return document
         End Function
 
+        ''' <summary>The mail's text (HTML made plain) and its pictures; a raw .eml also shows its headers.</summary>
+        Private Sub LoadMime(fileName As String, withHeaders As Boolean)
+            Dim message = MimeKit.MimeMessage.Load(fileName)
+            Dim text = If(message.HtmlBody IsNot Nothing, OfficeFiles.HtmlToText(message.HtmlBody), If(message.TextBody, ""))
+            If withHeaders Then
+                text = $"De: {message.From}{vbCr}Para: {message.To}{vbCr}Assunto: {message.Subject}{vbCr}Data: {message.Date:yyyy-MM-dd HH:mm:ss}{vbCr}{text}"
+            End If
+            Content.Text = text
+            For Each image In message.BodyParts.OfType(Of MimeKit.MimePart).Where(Function(part) part.ContentType.MediaType = "image")
+                Using data As New MemoryStream()
+                    image.Content.DecodeTo(data)
+                    AddPictureBytes(data.ToArray())
+                End Using
+            Next
+        End Sub
+
+        Friend Function AddPictureBytes(image As Byte()) As InlineShape
+            Dim size = OfficeFiles.PictureSize(image)
+            Dim picture As New InlineShape(image, size.Item1, size.Item2)
+            InlineShapes.Items.Add(picture)
+            Return picture
+        End Function
+
+        ''' <summary>
+        ''' The first-page header (its table as a bordered box, the first two lines as titles), the
+        ''' body text and the pictures, on pages of the document's size and margins.
+        ''' </summary>
         Public Sub ExportAsFixedFormat(OutputFileName As String, ExportFormat As WdExportFormat)
-            Throw New NotImplementedException("Word stand-in: PDF export")
+            Using flow As New PageFlow(OutputFileName, New iText.Kernel.Geom.PageSize(PageSetup.PageWidth, PageSetup.PageHeight), PageSetup.LeftMargin)
+                Dim header = sectionList(0).FirstPageHeader()
+                If header IsNot Nothing Then
+                    For Each table In header.Range.Tables.Items
+                        flow.Box(New Paragraphs(table.Text()).Items.Select(Function(p) p.Range.Text), 2, 10)
+                    Next
+                    If header.Range.Text <> "" Then flow.Text(header.Range.Text)
+                End If
+                For Each paragraph In New Paragraphs(Content.Text).Items
+                    flow.Text(paragraph.Range.Text)
+                Next
+                For Each picture In InlineShapes.Items
+                    flow.Picture(picture.Image, picture.Width, picture.Height)
+                Next
+            End Using
         End Sub
 
         Public Sub SaveAs2(FileName As String, Optional FileFormat As Object = Nothing)
-            Throw New NotImplementedException("Word stand-in: SaveAs2")
+            If FileFormat IsNot Nothing AndAlso CInt(FileFormat) = WdSaveFormat.wdFormatPDF Then
+                ExportAsFixedFormat(FileName, WdExportFormat.wdExportFormatPDF)
+            Else
+                WriteDocx(FileName)
+            End If
         End Sub
 
         Public Sub Save()
-            Throw New NotImplementedException("Word stand-in: Save")
+            If FilePath Is Nothing Then Throw New COMException("The document has never been saved: use SaveAs2.")
+            WriteDocx(FilePath)
+        End Sub
+
+        ''' <summary>Writes the body text as the package's document part, one paragraph a line.</summary>
+        Private Sub WriteDocx(target As String)
+            Dim body As New XElement(OfficeFiles.WordML + "body",
+                New Paragraphs(Content.Text).Items.Select(Function(p) New XElement(OfficeFiles.WordML + "p",
+                    New XElement(OfficeFiles.WordML + "r", New XElement(OfficeFiles.WordML + "t", New XAttribute(XNamespace.Xml + "space", "preserve"), p.Range.Text)))))
+            Dim xml As New XDocument(New XElement(OfficeFiles.WordML + "document", New XAttribute(XNamespace.Xmlns + "w", OfficeFiles.WordML.NamespaceName), body))
+            Dim parts As New Dictionary(Of String, Byte())
+            If FilePath IsNot Nothing AndAlso File.Exists(FilePath) Then
+                Using package = ZipFile.OpenRead(FilePath)
+                    For Each entry In package.Entries
+                        parts(entry.FullName) = OfficeFiles.Bytes(entry)
+                    Next
+                End Using
+            Else
+                parts("[Content_Types].xml") = Text.Encoding.UTF8.GetBytes("<?xml version=""1.0"" encoding=""UTF-8""?><Types xmlns=""http://schemas.openxmlformats.org/package/2006/content-types""><Default Extension=""rels"" ContentType=""application/vnd.openxmlformats-package.relationships+xml""/><Default Extension=""xml"" ContentType=""application/xml""/><Override PartName=""/word/document.xml"" ContentType=""application/vnd.openxmlformats-officedocument.wordprocessingml.document.main+xml""/></Types>")
+                parts("_rels/.rels") = Text.Encoding.UTF8.GetBytes("<?xml version=""1.0"" encoding=""UTF-8""?><Relationships xmlns=""http://schemas.openxmlformats.org/package/2006/relationships""><Relationship Id=""rId1"" Type=""http://schemas.openxmlformats.org/officeDocument/2006/relationships/officeDocument"" Target=""word/document.xml""/></Relationships>")
+            End If
+            parts("word/document.xml") = Text.Encoding.UTF8.GetBytes(xml.ToString())
+            Using output = File.Create(target), package As New ZipArchive(output, ZipArchiveMode.Create)
+                For Each item In parts
+                    Using stream = package.CreateEntry(item.Key).Open()
+                        stream.Write(item.Value, 0, item.Value.Length)
+                    End Using
+                Next
+            End Using
         End Sub
 
         Public Sub Close(Optional SaveChanges As Object = Nothing)
@@ -186,7 +291,7 @@ Namespace Microsoft.Office.Interop.Word
     End Class
 
     Public Class Paragraphs
-        Private ReadOnly items As List(Of Paragraph)
+        Friend ReadOnly Items As List(Of Paragraph)
 
         Friend Sub New(text As String)
             items = text.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr).TrimEnd(ChrW(13)).Split(ChrW(13)).
@@ -377,7 +482,10 @@ Namespace Microsoft.Office.Interop.Word
         End Sub
 
         Public Function AddPicture(FileName As String) As InlineShape
-            Throw New NotImplementedException("Word stand-in: AddPicture")
+            Dim picture = OfficeFiles.PictureSize(File.ReadAllBytes(FileName))
+            Dim shape As New InlineShape(File.ReadAllBytes(FileName), picture.Item1, picture.Item2)
+            pictures.Items.Add(shape)
+            Return shape
         End Function
     End Class
 End Namespace
