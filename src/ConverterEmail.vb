@@ -43,11 +43,12 @@ Public Class ConverterEmail
                 AddHeaderToExistingPDF(actualPdfPath, outputPath, headerInfo)
 
                 ' Rename the output file to match the input file name
-                If outputPath.ToLower() <> actualPdfPath.ToLower() Then
+                If Path.GetFullPath(outputPath).ToLower() <> Path.GetFullPath(actualPdfPath).ToLower() Then
                     ' The stamped copy takes the scanned file's name inside the output folder,
                     ' overwriting any file of that name. If that folder is the input folder, the
-                    ' source PDF itself is replaced. The case-insensitive test follows Windows
-                    ' path rules.
+                    ' source PDF itself is replaced. The paths are compared in full, so two
+                    ' spellings of the same file are one; the case-insensitive test follows
+                    ' Windows path rules.
                     File.Copy(outputPath, Path.Combine(Path.GetDirectoryName(outputPath), Path.GetFileName(actualPdfPath)), True)
                     File.Delete(outputPath)
                 End If

@@ -171,6 +171,7 @@ Public Class ExportTests
         Dim scan = Path.Combine(scans, "scan.pdf")
         File.WriteAllBytes(scan, MakePdf("Oficio NUIPC 1234/24.5PBLSB Ref. 123456789", "Anexo"))
         RunUi(Sub()
+                  OpenForm().Dispose()
                   Dim form = OpenForm()
                   form.txtMagistrado.Text = "Dra. Ana"
                   form.cboDigiType.SelectedItem = "Existe Suporte Fisico"
