@@ -108,7 +108,7 @@ Namespace Microsoft.Office.Interop.Word
                             Select(Function(p) String.Concat(p.Descendants().Where(Function(e) e.Name = OfficeFiles.WordML + "t" OrElse e.Name = OfficeFiles.WordML + "tab").
                                 Select(Function(e) If(e.Name = OfficeFiles.WordML + "tab", vbTab, e.Value)))))
                         For Each mediaEntry In package.Entries.Where(Function(e) e.FullName.StartsWith("word/media/"))
-                            document.AddPictureBytes(OfficeFiles.Bytes(mediaEntry))
+                            document.InlineShapes.Add(OfficeFiles.Bytes(mediaEntry))
                         Next
                     End Using
                 Case ".html", ".htm"
@@ -141,17 +141,10 @@ Namespace Microsoft.Office.Interop.Word
             For Each image In message.BodyParts.OfType(Of MimeKit.MimePart).Where(Function(part) part.ContentType.MediaType = "image")
                 Using data As New MemoryStream()
                     image.Content.DecodeTo(data)
-                    AddPictureBytes(data.ToArray())
+                    InlineShapes.Add(data.ToArray())
                 End Using
             Next
         End Sub
-
-        Friend Function AddPictureBytes(image As Byte()) As InlineShape
-            Dim size = OfficeFiles.PictureSize(image)
-            Dim picture As New InlineShape(image, size.Item1, size.Item2)
-            InlineShapes.Items.Add(picture)
-            Return picture
-        End Function
 
         ''' <summary>
         ''' The first-page header (its table as a bordered box, the first two lines as titles), the
@@ -427,6 +420,14 @@ Namespace Microsoft.Office.Interop.Word
     Public Class InlineShapes
         Friend ReadOnly Items As New List(Of InlineShape)
 
+        ''' <summary>A picture at its own size, from its pixels and resolution.</summary>
+        Friend Function Add(image As Byte()) As InlineShape
+            Dim size = OfficeFiles.PictureSize(image)
+            Dim picture As New InlineShape(image, size.Item1, size.Item2)
+            Items.Add(picture)
+            Return picture
+        End Function
+
         Public ReadOnly Property Count As Integer
             Get
                 Return Items.Count
@@ -482,10 +483,7 @@ Namespace Microsoft.Office.Interop.Word
         End Sub
 
         Public Function AddPicture(FileName As String) As InlineShape
-            Dim picture = OfficeFiles.PictureSize(File.ReadAllBytes(FileName))
-            Dim shape As New InlineShape(File.ReadAllBytes(FileName), picture.Item1, picture.Item2)
-            pictures.Items.Add(shape)
-            Return shape
+            Return pictures.Add(File.ReadAllBytes(FileName))
         End Function
     End Class
 End Namespace
