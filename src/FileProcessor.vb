@@ -524,10 +524,11 @@ Public Class FileProcessor
         Catch ex As Exception
             MessageBox.Show($"Error sending email: {ex.Message}", "Email Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            ' The COM objects are released even when sending fails. The forced collection then
-            ' finalizes any remaining runtime wrappers that still hold Outlook references.
-            If mailItem IsNot Nothing Then Marshal.ReleaseComObject(mailItem)
-            If outlookApp IsNot Nothing Then Marshal.ReleaseComObject(outlookApp)
+            ' The COM objects are released even when sending fails; a failed release is logged and
+            ' does not end the export. The forced collection then finalizes any remaining
+            ' runtime wrappers that still hold Outlook references.
+            ConverterExcel.SafeReleaseComObject(mailItem)
+            ConverterExcel.SafeReleaseComObject(outlookApp)
 
             ' Force garbage collection to release COM resources
             GC.Collect()

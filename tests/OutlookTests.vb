@@ -47,17 +47,20 @@ Public Class OutlookTests
     <Fact>
     Public Sub Partilhar_mails_the_pdf_to_the_group_address()
         RunUi(Sub()
+                  Dim main As New MainForm()
+                  main.Show()
                   Dim form = OpenForm()
+                  form.txtStrHeaderOutput.Text = Directory.CreateDirectory(Path.Combine(Home, "HabilusMail")).FullName
+                  File.WriteAllBytes(Path.Combine(form.txtStrHeaderExport.Text, "auto.pdf"), MakePdf("Expediente"))
+                  form.txtnstrHeaderText.Text = "123456789"
                   form.txtstrGroupEmail.Text = "turno@example.org"
                   form.txtAreaProcessual.Text = "Crime"
                   form.txtApresentante.Text = "PSP Loures"
                   form.txtObservacoes.Text = "Urgente"
-                  Dim pdf = Path.Combine(Home, "123456789.pdf")
-                  File.WriteAllBytes(pdf, MakePdf("Expediente"))
-                  Try
-                      Call New FileProcessor(form, Function() New HeaderInfo(form)).EmailPDF(pdf, "123456789")
-                  Catch ex As ArgumentException When ex.Message.Contains("Com object")
-                  End Try
+                  form.rdoEmail1.Checked = True
+                  form.btnExecute.PerformClick()
+                  WaitFor(Function() main.TabControl.SelectedTab.BackColor = Color.LightGreen)
+                  Assert.DoesNotContain(Messages, Function(m) m.StartsWith("An error occurred"))
               End Sub)
         Dim sent = MimeMessage.Load(Directory.GetFiles(OJPath("Outlook", "Sent"), "*.eml").Single())
         Assert.Equal("turno@example.org", sent.To.Mailboxes.Single().Address)
