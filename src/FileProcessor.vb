@@ -271,6 +271,7 @@ Public Class FileProcessor
 
             ' Busca por todos os arquivos PDF na pasta de entrada
             Dim pdfFiles As String() = Directory.GetFiles(strFolderPath, "*.pdf")
+            Array.Sort(pdfFiles, StringComparer.OrdinalIgnoreCase)
 
             Console.WriteLine($"Found {pdfFiles.Length} PDF files")
 
@@ -380,7 +381,7 @@ Public Class FileProcessor
         Using writer As New PdfWriter(outputPath)
             Using pdfDoc As New PdfDocument(writer)
                 ' Each input file gets one top-level bookmark named after the file, attached to
-                ' the root outline. Pages follow the order returned by GetFiles.
+                ' the root outline. Pages follow the order of pdfFiles (MergePDFs sorts it by name).
                 Dim bookmarks As PdfOutline = pdfDoc.GetOutlines(False)
                 Dim currentPage As Integer = 0
 
@@ -432,6 +433,7 @@ Public Class FileProcessor
 
             ' Obtém todos os arquivos PDF na pasta de entrada
             Dim pdfFiles As String() = Directory.GetFiles(inputFolderPath, "*.pdf")
+            Array.Sort(pdfFiles, StringComparer.OrdinalIgnoreCase)
 
             If pdfFiles.Length > 0 Then
                 ' Copia todos os PDFs para a pasta de saída, renomeando se necessário

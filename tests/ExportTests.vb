@@ -35,12 +35,12 @@ Public Class ExportTests
         RunUi(Sub()
                   Dim main As New MainForm()
                   main.Show()
-                  Dim form = Prepared("a.pdf", "b.pdf")
+                  Dim form = Prepared("03-oficio.pdf", "02-auto.pdf", "001-email.pdf")
                   form.rdoPrint.Checked = True
                   form.rdoDontPrint.Checked = True
                   form.btnExecute.PerformClick()
                   Assert.False(form.Visible)
-                  Assert.Equal({"a.pdf", "b.pdf"}, PageTexts(Path.Combine(output, "123456789.pdf")).OrderBy(Function(t) t))
+                  Assert.Equal({"001-email.pdf", "02-auto.pdf", "03-oficio.pdf"}, PageTexts(Path.Combine(output, "123456789.pdf")))
                   Assert.Equal("123456789.pdf", Clipboard.GetText())
                   Assert.Equal("DontPrint", File.ReadAllText(OJPath("ExportarEmails", "config", "SelectedOption.txt")))
                   Assert.Equal(1, Stats())
@@ -66,11 +66,11 @@ Public Class ExportTests
         RunUi(Sub()
                   Dim main As New MainForm()
                   main.Show()
-                  Dim form = Prepared("a.pdf", "b.pdf", "c.pdf")
+                  Dim form = Prepared("c.pdf", "b.pdf", "a.pdf")
                   form.chkSkipMergePDF.Checked = True
                   form.btnExecute.PerformClick()
                   Dim copies = {"123456789.pdf", "123456789_1.pdf", "123456789_2.pdf"}.Select(Function(name) PageTexts(Path.Combine(output, name)).Single())
-                  Assert.Equal({"a.pdf", "b.pdf", "c.pdf"}, copies.OrderBy(Function(t) t))
+                  Assert.Equal({"a.pdf", "b.pdf", "c.pdf"}, copies)
                   MarkedDone(main)
               End Sub)
     End Sub
