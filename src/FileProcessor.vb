@@ -335,9 +335,9 @@ Public Class FileProcessor
 
     Public Sub MergeWithQPDF(pdfFiles As String(), outputPath As String)
         Try
-            ' The executable name is appended directly to the text box value, so that folder path
-            ' must end with a path separator.
-            Dim qpdfPath As String = formInstance.txtStrHeaderQpdf.Text & "qpdf.exe"
+            ' The executable lies in the folder named by the text box, with or without a trailing
+            ' path separator.
+            Dim qpdfPath As String = Path.Combine(formInstance.txtStrHeaderQpdf.Text, "qpdf.exe")
             If Not File.Exists(qpdfPath) Then
                 Throw New FileNotFoundException($"QPDF executable not found at: {qpdfPath}")
             End If

@@ -158,7 +158,6 @@ Public Class CourtTests
     <Fact>
     Public Sub A_protected_pdf_sends_the_merge_through_qpdf()
         RunUi(Sub()
-                  OpenForm().Dispose()
                   Dim form = OpenForm()
                   form.txtStrHeaderOutput.Text = Path.Combine(Home, "HabilusMail")
                   Dim export = form.txtStrHeaderExport.Text
