@@ -204,6 +204,7 @@ Public Class TrnMagSharePointManager
 
             Dim libraries = lists.Select(Function(l) l.Title).ToList()
 
+            RaiseEvent LibrariesLoaded(libraries)
             Return libraries
         Catch ex As Exception
             _logger.LogError("LoadLibraries", ex)

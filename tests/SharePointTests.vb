@@ -45,7 +45,10 @@ Public Class SharePointTests
     Public Sub Libraries_and_their_files_are_listed()
         StoreCredentials("oficial", "segredo")
         Dim manager = Connected()
+        Dim loaded As List(Of String) = Nothing
+        AddHandler manager.LibrariesLoaded, Sub(libraries) loaded = libraries
         Assert.Equal({"Documentos", "Partilhados"}, manager.LoadLibraries().Result)
+        Assert.Equal({"Documentos", "Partilhados"}, loaded)
         Dim counts As New List(Of Integer)
         AddHandler manager.FilesLoaded, Sub(count) counts.Add(count)
         Dim files = manager.LoadFiles("Documentos").Result
