@@ -83,8 +83,8 @@ Public Class ConverterEmail
 
                 Dim fileContent As String = File.ReadAllText(mailPath)
                 ' Everything before the first "MIME-Version: 1.0" is dropped so Word opens the
-                ' temp file starting at the MIME headers. A file without that marker throws here,
-                ' and no PDF is produced.
+                ' temp file starting at the MIME headers. A file without that marker throws here to
+                ' the caller, and no PDF is produced.
                 Dim mimeIndex As Integer = fileContent.IndexOf("MIME-Version: 1.0")
 
                 If mimeIndex <> -1 Then
@@ -105,8 +105,10 @@ Public Class ConverterEmail
 
             Catch comEx As COMException
                 Console.WriteLine($"COM Error in ConvertEmailToPDF: {comEx.Message} (HRESULT: {comEx.HResult})")
+                Throw
             Catch ex As Exception
                 Console.WriteLine($"Error in ConvertEmailToPDF: {ex.Message}")
+                Throw
             Finally
                 CleanupWordObjects(doc, wordApp, wordProcess)
 
@@ -139,10 +141,12 @@ Public Class ConverterEmail
 
                         Dim headerHeight As Single = 50 ' Adjust this value as needed
 
-                        ' Move the page content down
-                        Dim canvas As New PdfCanvas(firstPage)
+                        ' Move the page content down: the matrix goes in a stream ahead of the
+                        ' content and the state is restored in a stream after it.
+                        Dim canvas As New PdfCanvas(firstPage.NewContentStreamBefore(), firstPage.GetResources(), pdfDocument)
                         canvas.SaveState()
                         canvas.ConcatMatrix(1, 0, 0, 1, 0, -headerHeight) ' Move down by adjusting the Y-coordinate
+                        canvas = New PdfCanvas(firstPage.NewContentStreamAfter(), firstPage.GetResources(), pdfDocument)
                         canvas.RestoreState()
 
                         ' Add header in the "new" space
@@ -158,6 +162,7 @@ Public Class ConverterEmail
         Catch ex As Exception
             Console.WriteLine($"Error in AddHeaderToExistingPDF: {ex.Message}")
             Console.WriteLine(ex.StackTrace)
+            Throw
         End Try
     End Sub
 

@@ -65,7 +65,11 @@ Public Class PdfTests
 
     <Fact>
     Public Sub Digitalization_header_is_stamped_centred_at_the_top_of_page_one()
-        Dim scan = Write("scan.pdf", MakePdf("Pagina um", "Pagina dois"))
+        Dim builder As New UglyToad.PdfPig.Writer.PdfDocumentBuilder()
+        Dim font = builder.AddStandard14Font(UglyToad.PdfPig.Fonts.Standard14Fonts.Standard14Font.Helvetica)
+        builder.AddPage(Content.PageSize.A4).AddText("Topo", 12, New UglyToad.PdfPig.Core.PdfPoint(60, 825), font)
+        builder.AddPage(Content.PageSize.A4).AddText("Pagina dois", 12, New UglyToad.PdfPig.Core.PdfPoint(60, 700), font)
+        Dim scan = Write("scan.pdf", builder.Build())
         Dim stamped = Path.Combine(folder, "stamped.pdf")
         Dim header = DirectCast(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(HeaderInfo)), HeaderInfo)
         header.UnidadeOrganica = "DIAP Loures"
@@ -88,6 +92,7 @@ Public Class PdfTests
             Dim right = lines(0).Max(Function(w) w.BoundingBox.Right)
             Assert.InRange(left + right, page.Width - 4, page.Width + 4)
             Assert.True(lines(0).All(Function(w) Math.Abs(w.Letters(0).PointSize - 8) < 0.1))
+            Assert.InRange(page.GetWords().Single(Function(w) w.Text = "Topo").BoundingBox.Bottom, 774, 776)
             Assert.Equal("Pagina dois", document.GetPage(2).Text)
         End Using
     End Sub

@@ -1,6 +1,7 @@
 ' Stand-in for the iText 7 kernel (iText.Kernel.*, iText.IO.Exceptions), which no registry serves here.
 ' Only the members DrataRel calls; the PDF work is handed on to the served package PdfPig.
 Imports UglyToad.PdfPig.Core
+Imports UglyToad.PdfPig.Graphics.Operations.SpecialGraphicsState
 Imports UglyToad.PdfPig.Outline
 Imports UglyToad.PdfPig.Outline.Destinations
 Imports UglyToad.PdfPig.Writer
@@ -313,6 +314,41 @@ Namespace iText.Kernel.Pdf
                 Builder.AddText(New String(line.Select(Function(c) If(AscW(c) < 256, c, "?"c)).ToArray()), fontSize, New PdfPoint(x, y), added)
             End Try
         End Sub
+
+        ''' <summary>A stream ahead of all the page's content; text is still drawn at the end.</summary>
+        Public Function NewContentStreamBefore() As PdfStream
+            Builder.SelectContentStream(0)
+            Builder.NewContentStreamBefore()
+            Dim stream As New PdfStream(Me, Builder.CurrentStream)
+            Builder.SelectContentStream(Builder.ContentStreams.Count - 1)
+            Return stream
+        End Function
+
+        ''' <summary>A stream after all the page's content, where text is drawn from now on.</summary>
+        Public Function NewContentStreamAfter() As PdfStream
+            Builder.SelectContentStream(Builder.ContentStreams.Count - 1)
+            Builder.NewContentStreamAfter()
+            Return New PdfStream(Me, Builder.CurrentStream)
+        End Function
+
+        Public Function GetResources() As PdfResources
+            Return New PdfResources()
+        End Function
+    End Class
+
+    ''' <summary>One content stream of a page being written.</summary>
+    Public Class PdfStream
+        Friend ReadOnly Page As PdfPage
+        Friend ReadOnly Content As PdfPageBuilder.IContentStream
+
+        Friend Sub New(page As PdfPage, content As PdfPageBuilder.IContentStream)
+            Me.Page = page
+            Me.Content = content
+        End Sub
+    End Class
+
+    ''' <summary>The page's resources; the page builder keeps them itself.</summary>
+    Public Class PdfResources
     End Class
 
     Public Class PdfOutline
@@ -359,25 +395,34 @@ End Namespace
 
 Namespace iText.Kernel.Pdf.Canvas
     ''' <summary>
-    ''' Graphics-state calls: a matrix concatenated between SaveState and RestoreState with nothing
-    ''' drawn in between leaves the page as it was, so they only hand the canvas back.
+    ''' Graphics-state calls written into one content stream of the page: a canvas over the page
+    ''' itself writes into a new stream after the page's content, where later text is drawn too.
     ''' </summary>
     Public Class PdfCanvas
         Friend ReadOnly Page As iText.Kernel.Pdf.PdfPage
+        Private ReadOnly stream As iText.Kernel.Pdf.PdfStream
 
         Public Sub New(page As iText.Kernel.Pdf.PdfPage)
-            Me.Page = page
+            Me.New(page.NewContentStreamAfter(), page.GetResources(), page.Document)
+        End Sub
+
+        Public Sub New(contentStream As iText.Kernel.Pdf.PdfStream, resources As iText.Kernel.Pdf.PdfResources, document As iText.Kernel.Pdf.PdfDocument)
+            Page = contentStream.Page
+            stream = contentStream
         End Sub
 
         Public Function SaveState() As PdfCanvas
+            stream.Content.Operations.Add(Push.Value)
             Return Me
         End Function
 
         Public Function RestoreState() As PdfCanvas
+            stream.Content.Operations.Add(Pop.Value)
             Return Me
         End Function
 
         Public Function ConcatMatrix(a As Double, b As Double, c As Double, d As Double, e As Double, f As Double) As PdfCanvas
+            stream.Content.Operations.Add(New ModifyCurrentTransformationMatrix({a, b, c, d, e, f}))
             Return Me
         End Function
     End Class
