@@ -137,8 +137,11 @@ Public Class ConverterExcel
 
             worksheet.PageSetup.LeftMargin = worksheet.Application.InchesToPoints(0.25)
             worksheet.PageSetup.RightMargin = worksheet.Application.InchesToPoints(0.25)
-            worksheet.PageSetup.TopMargin = worksheet.Application.InchesToPoints(0.5)
-            worksheet.PageSetup.BottomMargin = worksheet.Application.InchesToPoints(0.5)
+            ' Kept headers and footers keep the 1-inch margins AdjustForHeadersAndFooters set.
+            If removeHeadersFooters Then
+                worksheet.PageSetup.TopMargin = worksheet.Application.InchesToPoints(0.5)
+                worksheet.PageSetup.BottomMargin = worksheet.Application.InchesToPoints(0.5)
+            End If
 
             ' Compares the range size in points. For example, a range 600 wide and 400 tall prints
             ' landscape.

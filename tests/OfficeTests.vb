@@ -128,6 +128,11 @@ Public Class OfficeTests
             Assert.True(document.GetPage(1).Height > document.GetPage(1).Width)
             Assert.Contains("Linha 30", String.Join(" ", document.GetPages().Select(Function(p) p.Text)).Replace("Linha", " Linha"))
         End Using
+        Converting(Sub() ConverterExcel.ConvertExcelToPDF(InFolder("alto.xlsx"), InFolder("cabecalhos.pdf"), False))
+        Using document = UglyToad.PdfPig.PdfDocument.Open(InFolder("cabecalhos.pdf"))
+            Dim page = document.GetPage(1)
+            Assert.True(page.GetWords().All(Function(w) w.BoundingBox.Top <= page.Height - 72 AndAlso w.BoundingBox.Bottom >= 72))
+        End Using
     End Sub
 
     <Fact>
