@@ -350,13 +350,13 @@ Public Class FileProcessor
             ' Corrija a sintaxe do comando QPDF
             Dim qpdfCommand As String = $"""{qpdfPath}"" --empty --pages ""{inputDirectory}*.pdf"" -- ""{outputDirectory}{outputFileName}"""
 
-            ' Shell starts QPDF without waiting for it to finish. Success below is judged only by
-            ' the output file existing after a fixed 2-second pause, so the file may exist but
-            ' still be in progress when checked.
+            ' Shell waits for QPDF to finish. Success below is judged by the output file, so a
+            ' file left from an earlier run under the same name is removed first.
             Console.WriteLine($"Executing QPDF command: {qpdfCommand}")
+            If File.Exists(outputPath) Then File.Delete(outputPath)
 
             ' Execute o comando de mesclagem
-            Shell(qpdfCommand, AppWinStyle.Hide, False)
+            Shell(qpdfCommand, AppWinStyle.Hide, True)
 
             ' Copia o nome do arquivo de saída para a área de transferência
             Clipboard.SetText(outputFileName)

@@ -171,6 +171,10 @@ Public Class CourtTests
                   Dim merged = form.GetType().GetMethod("SaveAndMergeEmails", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                   merged.Invoke(form, Nothing)
                   Assert.Equal({"Um", "Dois", "Confidencial"}, PageTexts(Path.Combine(Home, "HabilusMail", "555.pdf")))
+
+                  File.WriteAllBytes(Path.Combine(export, "c.pdf"), MakePdf("Danificado").Take(200).ToArray())
+                  merged.Invoke(form, Nothing)
+                  Assert.False(File.Exists(Path.Combine(Home, "HabilusMail", "555.pdf")))
               End Sub)
     End Sub
 End Class
