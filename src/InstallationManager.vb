@@ -119,9 +119,12 @@ Public Class InstallationManager
 
     ' Log errors to a file
     Private Shared Sub LogError(message As String)
-        ' Logs to the shared ProgramData folder, not per user. This call is not guarded, so a
-        ' failed write here escapes the catch blocks that call it.
-        File.AppendAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "OJTools_InstallLog.txt"), $"{DateTime.Now}: {message}{Environment.NewLine}")
+        ' Logs to the shared ProgramData folder, not per user. A failed write is swallowed, so it
+        ' never escapes the catch blocks that call this.
+        Try
+            File.AppendAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "OJTools_InstallLog.txt"), $"{DateTime.Now}: {message}{Environment.NewLine}")
+        Catch
+        End Try
     End Sub
 
     ' Helper functions for file lists
