@@ -14,6 +14,7 @@ Public Class TrnMagDocumentManager
     Private _workingFilePath As String = Nothing
     Private _hasUnsavedChanges As Boolean = False
     Private _lastMergedFile As String = ""
+    Private _lastDespachoFile As String = ""
     Private _lastMergeTime As DateTime = DateTime.MinValue
     Private _isMerging As Boolean = False
     Private ReadOnly _logger As TrnMagLogger
@@ -163,15 +164,15 @@ Public Class TrnMagDocumentManager
     End Function
 
     ''' <summary>
-    ''' Reentry during a merge returns the previous result. So does a repeat within 5 seconds, where
-    ''' despachoFile is compared with the last output path.
+    ''' Reentry during a merge returns the previous result. So does a repeat of the same despacho
+    ''' within 5 seconds.
     ''' </summary>
     Public Function MergePdfFiles(despachoFile As String, originalFile As String) As String
         ' Avoid multiple simultaneous merges
         If _isMerging Then Return _lastMergedFile
 
         ' Check if we've recently merged the same file (within last 5 seconds)
-        If despachoFile = _lastMergedFile Then
+        If despachoFile = _lastDespachoFile Then
             If (DateTime.Now - _lastMergeTime).TotalSeconds < 5 Then
                 Return _lastMergedFile
             End If
@@ -206,6 +207,7 @@ Public Class TrnMagDocumentManager
 
             ' Update tracking variables
             _lastMergedFile = mergedFile
+            _lastDespachoFile = despachoFile
             _lastMergeTime = DateTime.Now
 
             Return mergedFile
@@ -350,8 +352,9 @@ Public Class TrnMagDocumentManager
             Dim key As RegistryKey = Registry.LocalMachine
             Dim softwareKey As String = "SOFTWARE\Microsoft\Windows NT\CurrentVersion\ProfileList\"
 
+            ' The profile list is keyed by security identifier, so the user's SID is read.
             Dim loggedOnUser As String = Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Authentication\LogonUI",
-                                                         "LastLoggedOnUser",
+                                                         "LastLoggedOnUserSID",
                                                          Environment.UserName)?.ToString().Split("\"c).Last()
 
             Using loggedOnUserRegistry As RegistryKey = key.OpenSubKey(softwareKey + loggedOnUser)
