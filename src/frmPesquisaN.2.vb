@@ -389,13 +389,15 @@ Partial Public Class frmPesquisaN
     End Sub
 
     ''' <summary>
-    ''' AppendAllText creates the log file but not the temp folder, which FrmPesquisaN_Load creates
-    ''' at the end of its steps. An exception here is not caught.
+    ''' The temp folder is created here too, as FrmPesquisaN_Load creates it only at the end of its
+    ''' steps. One lock for all forms and threads keeps appends from overlapping.
     ''' </summary>
+    Private Shared ReadOnly logLock As New Object()
     Private Sub LogError(errorMessage As String)
         Dim logFilePath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "temp", "errorlog.txt")
         Dim logEntry As String = $"{DateTime.Now}: {errorMessage}{Environment.NewLine}"
-        SyncLock logFilePath
+        SyncLock logLock
+            Directory.CreateDirectory(Path.GetDirectoryName(logFilePath))
             File.AppendAllText(logFilePath, logEntry)
         End SyncLock
     End Sub
@@ -429,7 +431,8 @@ Partial Public Class frmPesquisaN
         Dim folderPath As String = txtStrHeaderOutput.Text
         Dim rootNode As New TreeNode(folderPath)
         FolderTreeView.Nodes.Add(rootNode)
-        PopulateTreeViewWithFiles(folderPath, rootNode)
+        ' As on load, a folder that does not exist is shown without files.
+        If Directory.Exists(folderPath) Then PopulateTreeViewWithFiles(folderPath, rootNode)
         FolderTreeView.ExpandAll()
     End Sub
 

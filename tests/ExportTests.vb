@@ -140,6 +140,12 @@ Public Class ExportTests
                   form.Button3.PerformClick()
                   Assert.True(File.Exists(Path.Combine(output, "333.pdf")))
                   Assert.False(form.Visible)
+
+                  Dim missing = OpenForm()
+                  missing.txtStrHeaderOutput.Text = Path.Combine(Home, "SemPasta")
+                  Answer = DialogResult.Yes
+                  missing.Button3.PerformClick()
+                  Assert.Equal(0, missing.FolderTreeView.Nodes(0).Nodes.Count)
               End Sub)
     End Sub
 
