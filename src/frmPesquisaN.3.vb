@@ -30,23 +30,24 @@ Partial Public Class frmPesquisaN
             Await AhkScripts.ExecuteScriptAsync(script, 5000)
             Await Task.Delay(500)
 
-            ' Move clipboard fetch to main thread
-            Dim clipboardContent = Await GetClipboardTextAsync()
-            ' Invoke UI updates on main thread
-            InvokeOnMainThread(Sub()
-                                   targetTextBox.Text = clipboardContent
-                               End Sub)
-
             ' The script signals completion by writing this file, so this folder and file name
             ' must match what the script writes.
             Dim statusFilePath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "temp", statusFileName)
 
             ' Wait for the status file to be available (if it doesn't exist)
-            Do While Not File.Exists(statusFilePath)
-                ' There is no timeout, so the task waits as long as the status file is missing,
-                ' polling every 100 ms.
+            Dim deadline As DateTime = DateTime.Now.AddMilliseconds(5000)
+            Do While Not File.Exists(statusFilePath) AndAlso DateTime.Now < deadline
+                ' The script has ended by now, so a status file still missing after 5 seconds
+                ' will not come; polling every 100 ms until then.
                 Await Task.Delay(100)
             Loop
+
+            ' Move clipboard fetch to main thread, once the script has signalled completion
+            Dim clipboardContent = Await GetClipboardTextAsync()
+            ' Invoke UI updates on main thread
+            InvokeOnMainThread(Sub()
+                                   targetTextBox.Text = clipboardContent
+                               End Sub)
 
             ' Delete the status file to prevent leftover files
             File.Delete(statusFilePath)

@@ -106,6 +106,21 @@ Public Class CourtTests
     End Sub
 
     <Fact>
+    Public Sub A_script_that_ends_without_its_status_file_leaves_its_box_empty()
+        Dim failing = OJPath("DrataRel", "DrataRel", "Resources", "AutoHotkey64.exe")
+        File.WriteAllText(failing, "#!/bin/sh" & vbLf & "exit 2" & vbLf)
+        Process.Start("chmod", $"+x ""{failing}""").WaitForExit()
+        RunUi(Sub()
+                  Dim form = OpenForm()
+                  form.txtF7.Text = "antigo"
+                  Dim autoTask = form.GetType().GetMethod("AutoTask", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                  Dim run = DirectCast(autoTask.Invoke(form, {AhkScripts.ScF7, "status_SCf7.txt", form.txtF7}), Task)
+                  WaitFor(Function() run.IsCompleted, 20)
+                  Assert.Equal("", form.txtF7.Text)
+              End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Required_files_are_checked_and_Cleanup_removes_the_script_folder()
         Dim resources = OJPath("DrataRel", "DrataRel", "Resources")
         Assert.Equal("", AhkScripts.VerifyRequiredFiles())
