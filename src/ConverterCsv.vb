@@ -60,9 +60,10 @@ Public Class ConverterCsv
                 End Using
             End Using
         Catch ex As Exception
-            ' Failures, including a header with no data rows, are only written to the console, and
-            ' the caller gets no exception.
+            ' Failures, such as a missing or empty file, are written to the console and passed on
+            ' to the caller.
             Console.WriteLine($"Error converting CSV to PDF: {ex.Message}")
+            Throw
         End Try
     End Sub
 
@@ -98,6 +99,9 @@ Public Class ConverterCsv
                     Next
                     records.Add(record)
                 End While
+
+                ' A header with no data rows gives one empty row, so the header is still printed.
+                If records.Count = 0 Then records.Add(headers.Distinct().ToDictionary(Function(h) h, Function(h) ""))
 
                 Return records
             End Using

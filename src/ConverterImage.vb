@@ -16,8 +16,9 @@ Public Class ConverterImage
             ' Save as PDF
             wordDoc.ExportAsFixedFormat(outputPath, Word.WdExportFormat.wdExportFormatPDF)
         Catch ex As Exception
-            ' Errors only reach the console. The caller gets no exception.
+            ' Errors are written to the console and passed on to the caller.
             Console.WriteLine($"Error converting image to PDF: {ex.Message}")
+            Throw
         Finally
             ' Clean up
             If wordDoc IsNot Nothing Then

@@ -14,9 +14,9 @@ Public Class ConverterPowerPoint
             ' Save as PDF
             presentation.ExportAsFixedFormat(pdfPath, PpFixedFormatType.ppFixedFormatTypePDF, PpFixedFormatIntent.ppFixedFormatIntentScreen, MsoTriState.msoFalse, PpPrintHandoutOrder.ppPrintHandoutVerticalFirst, PpPrintOutputType.ppPrintOutputSlides, MsoTriState.msoFalse, Nothing, PpPrintRangeType.ppPrintAll, "", False, True, True, True, False)
         Catch ex As Exception
-            ' Failures are printed and swallowed, so the caller cannot tell whether the PDF was
-            ' written.
+            ' Failures are printed and passed on, so the caller can tell that no PDF was written.
             Console.WriteLine($"Error converting PowerPoint to PDF: {ex.Message}")
+            Throw
         Finally
             ' Clean up
             If presentation IsNot Nothing Then

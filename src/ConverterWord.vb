@@ -17,8 +17,9 @@ Public Class ConverterWord
             ' Export to PDF
             wordDocument.ExportAsFixedFormat(pdfPath, WdExportFormat.wdExportFormatPDF)
         Catch ex As Exception
-            ' Handle any errors
+            ' Handle any errors: printed, then passed on to the caller
             Console.WriteLine($"Error converting Word to PDF: {ex.Message}")
+            Throw
         Finally
             ' Clean up
             If wordDocument IsNot Nothing Then

@@ -136,6 +136,8 @@ Public Class FileProcessor
                 End Select
             Catch ex As Exception
                 Console.WriteLine($"Error in ConvertFileToPDF: {ex.Message}")
+                ' A failed conversion left no PDF, so the user is told the merge lacks the file.
+                If Not File.Exists(pdfPath) Then MessageBox.Show($"Error converting {Path.GetFileName(filePath)} to PDF: {ex.Message}", "Conversion Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub

@@ -36,11 +36,13 @@ Public Class ExportTests
                   Dim main As New MainForm()
                   main.Show()
                   Dim form = Prepared("03-oficio.pdf", "02-auto.pdf", "001-email.pdf")
+                  File.WriteAllText(Path.Combine(form.txtStrHeaderExport.Text, "04-folha.odt"), "not supported")
                   form.rdoPrint.Checked = True
                   form.rdoDontPrint.Checked = True
                   form.btnExecute.PerformClick()
                   Assert.False(form.Visible)
                   Assert.Equal({"001-email.pdf", "02-auto.pdf", "03-oficio.pdf"}, PageTexts(Path.Combine(output, "123456789.pdf")))
+                  Assert.Contains(Messages, Function(m) m.StartsWith("Error converting 04-folha.odt to PDF"))
                   Assert.Equal("123456789.pdf", Clipboard.GetText())
                   Assert.Equal("DontPrint", File.ReadAllText(OJPath("ExportarEmails", "config", "SelectedOption.txt")))
                   Assert.Equal(1, Stats())

@@ -122,5 +122,10 @@ Public Class PdfTests
             Assert.Contains("Notificação", all)
             Assert.Contains("Linha60", all.Replace(" ", ""))
         End Using
+
+        File.WriteAllLines(csv, {"Nome;Valor"})
+        ConverterCsv.ConvertCsvToPdf(csv, pdf)
+        Assert.Equal("NomeValor", PageTexts(pdf).Single().Replace(" ", ""))
+        Assert.ThrowsAny(Of Exception)(Sub() ConverterCsv.ConvertCsvToPdf(Path.Combine(folder, "falta.csv"), Path.Combine(folder, "falta.pdf")))
     End Sub
 End Class
