@@ -107,8 +107,9 @@ Public Class FileProcessor
         Dim fileNameWithoutExtension As String = Path.GetFileNameWithoutExtension(filePath)
         Dim pdfPath As String = Path.Combine(outputFolderPath, fileNameWithoutExtension & ".pdf")
 
-        ' The output name drops the extension, so "a.doc" and "a.xls" both target "a.pdf" in the
-        ' same folder.
+        ' The output name drops the extension. When that PDF already exists, as for "a.pdf" beside
+        ' "a.docx" or "a.doc" beside "a.xls", the whole name is kept instead: "a.docx.pdf".
+        If fileExtension <> ".pdf" AndAlso File.Exists(pdfPath) Then pdfPath = Path.Combine(outputFolderPath, Path.GetFileName(filePath) & ".pdf")
         If fileExtension <> ".pdf" Then
             Try
                 Select Case fileExtension
@@ -551,7 +552,8 @@ Public Class FileProcessor
                 ' Cria um caminho de destino para o arquivo
                 Dim destinationPath As String = Path.Combine(destinationFolderPath, Path.GetFileName(filePath))
 
-                ' Move o arquivo para a pasta de destino
+                ' Move o arquivo para a pasta de destino, substituindo o de uma exportação anterior
+                If File.Exists(destinationPath) Then File.Delete(destinationPath)
                 File.Move(filePath, destinationPath)
                 Console.WriteLine($"Moved audio/video file: {filePath} to {destinationPath}")
             End If

@@ -37,11 +37,12 @@ Public Class ExportTests
                   main.Show()
                   Dim form = Prepared("03-oficio.pdf", "02-auto.pdf", "001-email.pdf")
                   File.WriteAllText(Path.Combine(form.txtStrHeaderExport.Text, "04-folha.odt"), "not supported")
+                  File.WriteAllText(Path.Combine(form.txtStrHeaderExport.Text, "02-auto.txt"), "Auto em texto")
                   form.rdoPrint.Checked = True
                   form.rdoDontPrint.Checked = True
                   form.btnExecute.PerformClick()
                   Assert.False(form.Visible)
-                  Assert.Equal({"001-email.pdf", "02-auto.pdf", "03-oficio.pdf"}, PageTexts(Path.Combine(output, "123456789.pdf")))
+                  Assert.Equal({"001-email.pdf", "02-auto.pdf", "Auto em texto", "03-oficio.pdf"}, PageTexts(Path.Combine(output, "123456789.pdf")))
                   Assert.Contains(Messages, Function(m) m.StartsWith("Error converting 04-folha.odt to PDF"))
                   Assert.Equal("123456789.pdf", Clipboard.GetText())
                   Assert.Equal("DontPrint", File.ReadAllText(OJPath("ExportarEmails", "config", "SelectedOption.txt")))
