@@ -49,7 +49,8 @@ Public Class TrnMagSharePointManager
                 securePassword.AppendChar(c)
             Next
 
-            ' Connect to SharePoint
+            ' Connect to SharePoint, releasing the context of an earlier connection
+            _clientContext?.Dispose()
             _clientContext = New ClientContext(sharePointUrl)
             _clientContext.Credentials = New SharePointOnlineCredentials(username, securePassword)
 
@@ -151,7 +152,8 @@ Public Class TrnMagSharePointManager
 
         Try
             Dim targetLibrary As List = _clientContext.Web.Lists.GetByTitle(libraryName)
-            Using fileStream As New System.IO.FileStream(filePath, IO.FileMode.Open)
+            ' Read access alone, so a read-only file or one another program has open can be sent.
+            Using fileStream As New System.IO.FileStream(filePath, IO.FileMode.Open, IO.FileAccess.Read)
                 Dim fileName As String = System.IO.Path.GetFileName(filePath)
                 ' Only the file name is kept, so the file lands in the library's root folder and
                 ' replaces any file with the same name there.

@@ -74,6 +74,13 @@ Public Class SharePointTests
         File.Delete(uploaded)
         Assert.True(manager.UploadFile(upload, "Partilhados").Result)
         Assert.False(File.Exists(uploaded))
+
+        Dim held = Path.Combine(Home, "aberto.pdf")
+        File.WriteAllText(held, "aberto")
+        Using reader As New FileStream(held, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Assert.True(manager.UploadFile(held, "Partilhados").Result)
+        End Using
+        Assert.Equal("aberto", File.ReadAllText(Path.Combine(site, "Partilhados", "aberto.pdf")))
     End Sub
 
     <Fact>
