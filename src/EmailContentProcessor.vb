@@ -476,7 +476,7 @@ Public Class EmailContentProcessor
             Dim mhtMessage As New MimeMessage()
             mhtMessage.From.Add(message.From(0))
             mhtMessage.To.AddRange(message.To)
-            mhtMessage.Subject = message.Subject
+            mhtMessage.Subject = If(message.Subject, "")
             mhtMessage.Body = relatedPart
 
             ' Save the MHT file
@@ -760,7 +760,8 @@ Public Class EmailContentProcessor
         Dim allMatches As New HashSet(Of String)()
 
         For Each input As String In inputs
-            For Each regexMatch As Match In myregex_Result.Matches(input)
+            ' An e-mail without a subject gives Nothing, searched as empty text.
+            For Each regexMatch As Match In myregex_Result.Matches(If(input, ""))
                 Dim cleanedMatch As String = myRegex.Replace(regexMatch.Value, "/").Replace(" ", "").ToUpper()
                 allMatches.Add(cleanedMatch)
                 labelCheck = True
@@ -802,8 +803,10 @@ Public Class EmailContentProcessor
         filePath = TruncateFilePath(filePath, 255)
 
         Do While File.Exists(filePath)
-            Dim uniqueFileName As String = $"{fileNameWithoutExt}_{count}{extension}"
-            filePath = TruncateFilePath(Path.Combine(directoryPath, uniqueFileName), 255)
+            ' The name is shortened before the suffix is added, so truncation never cuts it off.
+            Dim shortenedName As String = Path.GetFileNameWithoutExtension(TruncateFilePath(Path.Combine(directoryPath, fileNameWithoutExt & extension), 255 - $"_{count}".Length))
+            Dim uniqueFileName As String = $"{shortenedName}_{count}{extension}"
+            filePath = Path.Combine(directoryPath, uniqueFileName)
             count += 1
         Loop
 

@@ -53,7 +53,28 @@ Public Class FormTests
                   Assert.Contains("987/23.0GCLSB", found)
                   Assert.Equal("1234/24.5PBLSB", form.txtResultDetails.Text)
                   Assert.Contains("123456789", form.lstResultsRef.Items.Cast(Of Object).Select(Function(i) i.ToString()))
+
+                  message.Headers.Remove(HeaderId.Subject)
+                  message.WriteTo(eml)
+                  Dim again As New frmPesquisaN()
+                  MainForm.OpenEmail(again, eml)
+                  Assert.True(File.Exists(Path.Combine(export, "001-email.mht")))
+                  Assert.Contains("987/23.0GCLSB", again.lstResults.Items.Cast(Of Object).Select(Function(i) i.ToString()))
               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub A_long_file_name_already_taken_gets_a_numbered_name_within_the_path_limit()
+        Dim folder = Directory.CreateDirectory(Path.Combine(Home, "longos")).FullName
+        Dim unique = GetType(EmailContentProcessor).GetMethod("GetUniqueFilePath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim processor As New EmailContentProcessor(Nothing)
+        Dim requested = Path.Combine(folder, New String("a"c, 250) & ".pdf")
+        Dim first = CStr(unique.Invoke(processor, {requested}))
+        File.WriteAllText(first, "x")
+        Dim search = Task.Run(Function() CStr(unique.Invoke(processor, {requested})))
+        Assert.True(search.Wait(10000))
+        Assert.EndsWith("_1.pdf", search.Result)
+        Assert.Equal(255, search.Result.Length)
     End Sub
 
     <Fact>
