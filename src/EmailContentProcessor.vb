@@ -874,6 +874,8 @@ Public Class EmailContentProcessor
                 Console.WriteLine($"Error processing embedded EML file {emlFile}: {ex.Message}")
             End Try
         Next
+        ' A message attached to one of these was moved up as a new .eml file; those go in turn.
+        If Directory.GetFiles(outputFolder, "*.eml", SearchOption.AllDirectories).Except(emlFiles).Any() Then ProcessEmbeddedEmlFiles(outputFolder)
     End Sub
 
     Private Sub ProcessEmbeddedMessageContent(message As MimeMessage, outputFolder As String, emlFilePath As String)

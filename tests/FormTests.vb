@@ -64,6 +64,39 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub A_message_inside_an_attached_message_is_unpacked_too()
+        FreshInstall()
+        Dim inner As New MimeMessage()
+        inner.From.Add(New MailboxAddress("GNR", "gnr@example.org"))
+        inner.Subject = "Interno"
+        Dim innerBody As New BodyBuilder With {.TextBody = "Auto junto."}
+        innerBody.Attachments.Add("interno.pdf", MakePdf("Auto NUIPC 321/25.7ABCDE"))
+        inner.Body = innerBody.ToMessageBody()
+        Dim middle As New MimeMessage()
+        middle.From.Add(New MailboxAddress("PSP", "psp@example.org"))
+        middle.Subject = "Meio"
+        Dim middleBody As New BodyBuilder With {.TextBody = "Reencaminho."}
+        middleBody.Attachments.Add(New MessagePart With {.Message = inner})
+        middle.Body = middleBody.ToMessageBody()
+        Dim outer As New MimeMessage()
+        outer.From.Add(New MailboxAddress("Central", "central@example.org"))
+        outer.Subject = "Fora"
+        Dim outerBody As New BodyBuilder With {.TextBody = "Ver anexo."}
+        outerBody.Attachments.Add(New MessagePart With {.Message = middle})
+        outer.Body = outerBody.ToMessageBody()
+        Dim eml = Path.Combine(Home, "fora.eml")
+        outer.WriteTo(eml)
+        RunUi(Sub()
+                  Dim form As New frmPesquisaN()
+                  MainForm.OpenEmail(form, eml)
+                  Dim files = Directory.GetFiles(form.txtStrHeaderExport.Text).Select(Function(f) Path.GetFileName(f)).ToList()
+                  Assert.Contains(files, Function(f) f.EndsWith("interno.pdf"))
+                  Assert.DoesNotContain(files, Function(f) f.EndsWith(".eml"))
+                  Assert.Contains("321/25.7ABCDE", form.lstResults.Items.Cast(Of Object).Select(Function(i) i.ToString()))
+              End Sub)
+    End Sub
+
+    <Fact>
     Public Sub A_long_file_name_already_taken_gets_a_numbered_name_within_the_path_limit()
         Dim folder = Directory.CreateDirectory(Path.Combine(Home, "longos")).FullName
         Dim unique = GetType(EmailContentProcessor).GetMethod("GetUniqueFilePath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
