@@ -321,8 +321,8 @@ Public Class EmailContentProcessor
                     attachment.Content.DecodeTo(outputStream)
                 End Using
 
-                ' Track the saved file
-                savedFiles.Add(Path.GetFileNameWithoutExtension(originalFileName).ToLower(), filePath)
+                ' Track the saved file; a later file with the same base name takes the entry
+                savedFiles(Path.GetFileNameWithoutExtension(originalFileName).ToLower()) = filePath
 
                 Console.WriteLine("Saved attachment: " & filePath)
 
@@ -454,7 +454,8 @@ Public Class EmailContentProcessor
 
             ' Add email body content
             If Not String.IsNullOrEmpty(bodyContent) Then
-                sb.AppendLine(SimplifyHtml(bodyContent))
+                ' A plain-text body is encoded, with its line breaks kept.
+                sb.AppendLine(If(message.HtmlBody Is Nothing AndAlso message.TextBody IsNot Nothing, HttpUtility.HtmlEncode(bodyContent).Replace(vbLf, "<br>"), SimplifyHtml(bodyContent)))
             Else
                 sb.AppendLine("<p>Este Email Não Contem Texto</p>")
             End If
@@ -588,7 +589,7 @@ Public Class EmailContentProcessor
             ' Microsoft Office
             Case "vnd.ms-outlook"
                 Return ".msg"
-            Case "msword", "vnd.openxmlformats-officedocument.wordprocessingml.document", "vnd.ms-word.document.macroEnabled.12", "vnd.ms-word.template.macroEnabled.12", "vnd.oasis.opendocument.text"
+            Case "msword", "vnd.openxmlformats-officedocument.wordprocessingml.document", "vnd.ms-word.document.macroenabled.12", "vnd.ms-word.template.macroenabled.12", "vnd.oasis.opendocument.text"
                 Return ".doc"
             Case "rtf"
                 Return ".rtf"
@@ -602,7 +603,7 @@ Public Class EmailContentProcessor
                 Return ".html"
 
                 ' Excel
-            Case "vnd.ms-excel", "vnd.openxmlformats-officedocument.spreadsheetml.sheet", "vnd.ms-excel.sheet.macroEnabled.12", "vnd.ms-excel.template.macroEnabled.12", "vnd.oasis.opendocument.spreadsheet"
+            Case "vnd.ms-excel", "vnd.openxmlformats-officedocument.spreadsheetml.sheet", "vnd.ms-excel.sheet.macroenabled.12", "vnd.ms-excel.template.macroenabled.12", "vnd.oasis.opendocument.spreadsheet"
                 Return ".xls"
             Case "csv"
                 Return ".csv"

@@ -20,6 +20,8 @@ Public Class PDFProcessor
 
         While Not success AndAlso attempt < maxRetries
             Try
+                ' Text from a failed attempt is dropped, so a retry does not repeat it.
+                textContent.Clear()
                 Using pdfDoc As New PdfDocument(New PdfReader(pdfPath))
                     Dim numberOfPages As Integer = pdfDoc.GetNumberOfPages()
                     ' iText numbers pages from 1.
