@@ -429,6 +429,8 @@ Partial Public Class frmPesquisaN
     ''' </summary>
     Private ReadOnly DEFAULT_ITEMS As String() = {"Existe Suporte Fisico", "n.º 13 do art. 144 do CPC"}
     Private isInitialized As Boolean = False
+    ' Set when a click's own checkbox edit was committed, so the click handler does not toggle again.
+    Private checkBoxCommitted As Boolean = False
 
     ' Component initialization method
     Private Sub InitializeTipoPapelComponents()
@@ -574,6 +576,7 @@ Partial Public Class frmPesquisaN
     Private Sub dgvTipoPapel_CurrentCellDirtyStateChanged(sender As Object, e As EventArgs)
         If TypeOf dgvTipoPapel.CurrentCell Is DataGridViewCheckBoxCell Then
             dgvTipoPapel.CommitEdit(DataGridViewDataErrorContexts.Commit)
+            checkBoxCommitted = True
         End If
     End Sub
 
@@ -593,8 +596,9 @@ Partial Public Class frmPesquisaN
                     Return
                 End If
 
-                ' Toggle the checkbox value
-                row.Cells(0).Value = Not CBool(row.Cells(0).Value)
+                ' Toggle the checkbox value, unless the click's edit was already committed
+                If Not checkBoxCommitted Then row.Cells(0).Value = Not CBool(row.Cells(0).Value)
+                checkBoxCommitted = False
                 Console.WriteLine($"Checkbox value changed to: {row.Cells(0).Value}")
 
                 ' Update ComboBox immediately

@@ -197,6 +197,14 @@ Public Class FormTests
                   Assert.Equal({"E-Mail - Recibos", "Queixa"}, form.cboTipoPapel.Items.Cast(Of String).ToArray())
                   form.cboTipoPapel.SelectedItem = "Queixa"
 
+                  ' A click as .NET delivers it: the cell's edit is committed through the dirty-state event first.
+                  Dim other = rows.First(Function(r) r.Cells(1).Value <> "E-Mail - Recibos" AndAlso r.Cells(1).Value <> "Queixa")
+                  form.dgvTipoPapel.CurrentCell = other.Cells(0)
+                  other.Cells(0).Value = True
+                  Raise(form.dgvTipoPapel, "OnCurrentCellDirtyStateChanged", EventArgs.Empty)
+                  Raise(form.dgvTipoPapel, "OnCellContentClick", New DataGridViewCellEventArgs(0, other.Index))
+                  Assert.True(CBool(other.Cells(0).Value))
+
                   Dim again = OpenForm()
                   Assert.Equal("Queixa", again.cboTipoPapel.SelectedItem)
               End Sub)
