@@ -388,11 +388,11 @@ Partial Public Class frmPesquisaN
         End If
     End Sub
 
+    Private Shared ReadOnly logLock As New Object()
     ''' <summary>
     ''' The temp folder is created here too, as FrmPesquisaN_Load creates it only at the end of its
     ''' steps. One lock for all forms and threads keeps appends from overlapping.
     ''' </summary>
-    Private Shared ReadOnly logLock As New Object()
     Private Sub LogError(errorMessage As String)
         Dim logFilePath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "OJTools", "ExportarEmails", "temp", "errorlog.txt")
         Dim logEntry As String = $"{DateTime.Now}: {errorMessage}{Environment.NewLine}"
