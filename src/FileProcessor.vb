@@ -107,10 +107,10 @@ Public Class FileProcessor
         Dim fileNameWithoutExtension As String = Path.GetFileNameWithoutExtension(filePath)
         Dim pdfPath As String = Path.Combine(outputFolderPath, fileNameWithoutExtension & ".pdf")
 
-        ' The output name drops the extension. When that PDF already exists, as for "a.pdf" beside
-        ' "a.docx" or "a.doc" beside "a.xls", the whole name is kept instead: "a.docx.pdf".
-        If fileExtension <> ".pdf" AndAlso File.Exists(pdfPath) Then pdfPath = Path.Combine(outputFolderPath, Path.GetFileName(filePath) & ".pdf")
         If fileExtension <> ".pdf" Then
+            ' The output name drops the extension. When that PDF already exists, as for "a.pdf"
+            ' beside "a.docx" or "a.doc" beside "a.xls", the whole name is kept instead: "a.docx.pdf".
+            If File.Exists(pdfPath) Then pdfPath = Path.Combine(outputFolderPath, Path.GetFileName(filePath) & ".pdf")
             Try
                 Select Case fileExtension
                     Case ".mht"

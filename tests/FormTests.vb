@@ -66,24 +66,18 @@ Public Class FormTests
     <Fact>
     Public Sub A_message_inside_an_attached_message_is_unpacked_too()
         FreshInstall()
-        Dim inner As New MimeMessage()
-        inner.From.Add(New MailboxAddress("GNR", "gnr@example.org"))
-        inner.Subject = "Interno"
-        Dim innerBody As New BodyBuilder With {.TextBody = "Auto junto."}
-        innerBody.Attachments.Add("interno.pdf", MakePdf("Auto NUIPC 321/25.7ABCDE"))
-        inner.Body = innerBody.ToMessageBody()
-        Dim middle As New MimeMessage()
-        middle.From.Add(New MailboxAddress("PSP", "psp@example.org"))
-        middle.Subject = "Meio"
-        Dim middleBody As New BodyBuilder With {.TextBody = "Reencaminho."}
-        middleBody.Attachments.Add(New MessagePart With {.Message = inner})
-        middle.Body = middleBody.ToMessageBody()
-        Dim outer As New MimeMessage()
-        outer.From.Add(New MailboxAddress("Central", "central@example.org"))
-        outer.Subject = "Fora"
-        Dim outerBody As New BodyBuilder With {.TextBody = "Ver anexo."}
-        outerBody.Attachments.Add(New MessagePart With {.Message = middle})
-        outer.Body = outerBody.ToMessageBody()
+        Dim mailWith = Function(subject As String, attachment As MimeEntity)
+                           Dim message As New MimeMessage()
+                           message.From.Add(New MailboxAddress("PSP", "psp@example.org"))
+                           message.Subject = subject
+                           Dim body As New BodyBuilder With {.TextBody = "Ver anexo."}
+                           body.Attachments.Add(attachment)
+                           message.Body = body.ToMessageBody()
+                           Return message
+                       End Function
+        Dim inner = mailWith("Interno", New BodyBuilder().Attachments.Add("interno.pdf", MakePdf("Auto NUIPC 321/25.7ABCDE")))
+        Dim middle = mailWith("Meio", New MessagePart With {.Message = inner})
+        Dim outer = mailWith("Fora", New MessagePart With {.Message = middle})
         Dim eml = Path.Combine(Home, "fora.eml")
         outer.WriteTo(eml)
         RunUi(Sub()
