@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Threading
 Imports System.Runtime.InteropServices
-Imports itextWord = Microsoft.Office.Interop.Word
+Imports Word = Microsoft.Office.Interop.Word
 Imports System.Text.RegularExpressions
 Imports System.Text
 Imports iText.Kernel.Pdf
@@ -59,15 +59,15 @@ Public Class ConverterEmail
         Else
             Console.WriteLine("Non-Digitalizacao mode: Converting email to PDF")
 
-            Dim wordApp As itextWord.Application = Nothing
-            Dim doc As itextWord.Document = Nothing
+            Dim wordApp As Word.Application = Nothing
+            Dim doc As Word.Document = Nothing
             Dim wordProcess As Process = Nothing
             ' GetTempFileName creates an empty file straight away. The Finally block deletes it on
             ' every path, including failures before it is filled.
             Dim tempFilePath As String = Path.GetTempFileName()
 
             Try
-                wordApp = New itextWord.Application()
+                wordApp = New Word.Application()
                 ' Together with the pauses after Open and after the header, this adds about three
                 ' seconds to each conversion.
                 Thread.Sleep(2000)
@@ -101,7 +101,7 @@ Public Class ConverterEmail
                 AddCustomHeaderToWord(doc, headerInfo)
                 Thread.Sleep(500)
 
-                doc.ExportAsFixedFormat(outputPath, itextWord.WdExportFormat.wdExportFormatPDF)
+                doc.ExportAsFixedFormat(outputPath, Word.WdExportFormat.wdExportFormatPDF)
 
             Catch comEx As COMException
                 Console.WriteLine($"COM Error in ConvertEmailToPDF: {comEx.Message} (HRESULT: {comEx.HResult})")
@@ -219,7 +219,7 @@ Public Class ConverterEmail
     ''' <summary>
     ''' Shrinks oversized inline pictures so each fits the page's text area.
     ''' </summary>
-    Private Shared Sub ResizeImages(ByVal Document As itextWord.Document)
+    Private Shared Sub ResizeImages(ByVal Document As Word.Document)
         ' The usable area is the page minus margins, gutter and a further 50 points. Example: A4
         ' (595 x 842) with 72-point margins and no gutter gives 401 wide by 648 high.
         Dim pageHeight As Double = Document.PageSetup.PageHeight - (Document.PageSetup.TopMargin + Document.PageSetup.BottomMargin + 50)
@@ -228,9 +228,9 @@ Public Class ConverterEmail
         For i As Integer = 1 To Document.InlineShapes.Count
             ' Only embedded and linked pictures are considered. Other inline shapes keep their
             ' size.
-            If Document.InlineShapes(i).Type = itextWord.WdInlineShapeType.wdInlineShapePicture Or
-            Document.InlineShapes(i).Type = itextWord.WdInlineShapeType.wdInlineShapeLinkedPicture Then
-                Dim ils As itextWord.InlineShape = Document.InlineShapes(i)
+            If Document.InlineShapes(i).Type = Word.WdInlineShapeType.wdInlineShapePicture Or
+            Document.InlineShapes(i).Type = Word.WdInlineShapeType.wdInlineShapeLinkedPicture Then
+                Dim ils As Word.InlineShape = Document.InlineShapes(i)
 
                 ' Images already inside the area are left alone. Images are never enlarged.
                 If ils.Width > pageWidth Or ils.Height > pageHeight Then
@@ -257,35 +257,35 @@ Public Class ConverterEmail
     ''' Builds a bordered one-cell table in the first-page header. Nothing changes when EnableHeader
     ''' is False.
     ''' </summary>
-    Private Shared Sub AddCustomHeaderToWord(ByVal doc As itextWord.Document, ByVal headerInfo As HeaderInfo)
+    Private Shared Sub AddCustomHeaderToWord(ByVal doc As Word.Document, ByVal headerInfo As HeaderInfo)
         If headerInfo.EnableHeader Then
             ' Get the first section of the document
-            Dim section As itextWord.Section = doc.Sections(1)
+            Dim section As Word.Section = doc.Sections(1)
 
             ' Set the header to be different for the first page
             section.PageSetup.DifferentFirstPageHeaderFooter = True
 
             ' Clear any existing headers
-            Dim header As itextWord.HeaderFooter = section.Headers(itextWord.WdHeaderFooterIndex.wdHeaderFooterFirstPage)
+            Dim header As Word.HeaderFooter = section.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage)
             ' Only the first-page header is cleared and replaced. The other pages keep whatever
             ' headers the document already had.
             header.Range.Delete()
 
             ' Add table to the header
-            Dim table As itextWord.Table = header.Range.Tables.Add(header.Range, 1, 1)
+            Dim table As Word.Table = header.Range.Tables.Add(header.Range, 1, 1)
 
             ' Add borders to the table
             table.Borders.Enable = True
-            table.Borders.OutsideLineStyle = itextWord.WdLineStyle.wdLineStyleSingle
-            table.Borders.OutsideLineWidth = itextWord.WdLineWidth.wdLineWidth150pt
+            table.Borders.OutsideLineStyle = Word.WdLineStyle.wdLineStyleSingle
+            table.Borders.OutsideLineWidth = Word.WdLineWidth.wdLineWidth150pt
 
             ' Set the table alignment and preferred width
-            table.Rows.SetLeftIndent(0, itextWord.WdRulerStyle.wdAdjustNone)
+            table.Rows.SetLeftIndent(0, Word.WdRulerStyle.wdAdjustNone)
             table.PreferredWidth = doc.PageSetup.PageWidth - doc.PageSetup.LeftMargin - doc.PageSetup.RightMargin
             table.AllowAutoFit = False
 
             ' Set content in the single cell
-            Dim cellRange As itextWord.Range = table.Cell(1, 1).Range
+            Dim cellRange As Word.Range = table.Cell(1, 1).Range
             Dim cellText As StringBuilder = New StringBuilder()
 
             ' Add "Registo de Entrada" as the first line
@@ -376,7 +376,7 @@ Public Class ConverterEmail
             table.Cell(1, 1).RightPadding = 4
 
             ' Ensure the table doesn't autofit in a way that adds extra space
-            table.AutoFitBehavior(itextWord.WdAutoFitBehavior.wdAutoFitFixed)
+            table.AutoFitBehavior(Word.WdAutoFitBehavior.wdAutoFitFixed)
 
             ' Remove any space after the header content
             header.Range.ParagraphFormat.SpaceAfter = 0
@@ -388,7 +388,7 @@ Public Class ConverterEmail
     ''' Paragraphs 1 and 2 are always styled as title lines. When no location line was added,
     ''' paragraph 2 is the first detail line and gets the bold, centred title style.
     ''' </summary>
-    Private Shared Sub FormatHeaderText(ByVal cellRange As itextWord.Range)
+    Private Shared Sub FormatHeaderText(ByVal cellRange As Word.Range)
         ' Formatar as duas primeiras linhas (título e subtítulo) com 10 e negrito e alinhamento centrado
         For i As Integer = 1 To 2
             With cellRange.Paragraphs(i).Range.Font
@@ -396,7 +396,7 @@ Public Class ConverterEmail
                 .Size = 10 ' Definir o tamanho da fonte para ambas as linhas
                 .Bold = True
             End With
-            cellRange.Paragraphs(i).Alignment = itextWord.WdParagraphAlignment.wdAlignParagraphCenter ' Alinhamento centrado
+            cellRange.Paragraphs(i).Alignment = Word.WdParagraphAlignment.wdAlignParagraphCenter ' Alinhamento centrado
         Next
 
         ' Adicionar espaçamento extra após a segunda linha
@@ -409,29 +409,29 @@ Public Class ConverterEmail
                 .Size = 10
                 .Bold = 0
                 .Italic = 0
-                .Color = itextWord.WdColor.wdColorBlack
+                .Color = Word.WdColor.wdColorBlack
             End With
 
-            cellRange.Paragraphs(i).Alignment = itextWord.WdParagraphAlignment.wdAlignParagraphLeft ' Linhas restantes à esquerda
+            cellRange.Paragraphs(i).Alignment = Word.WdParagraphAlignment.wdAlignParagraphLeft ' Linhas restantes à esquerda
             cellRange.Paragraphs(i).SpaceBefore = 0 ' Remover qualquer espaço antes
             cellRange.Paragraphs(i).SpaceAfter = 6 ' Adicionar espaço uniforme após cada linha
         Next
 
         ' Ajuste de linhas para evitar excesso de espaço entre elas
-        cellRange.ParagraphFormat.LineSpacingRule = itextWord.WdLineSpacing.wdLineSpaceSingle
+        cellRange.ParagraphFormat.LineSpacingRule = Word.WdLineSpacing.wdLineSpaceSingle
     End Sub
 
 #End Region
 
     ''' <summary>
-    ''' GetWindowThreadProcessId writes the process id into handle. Any failure returns Nothing
+    ''' GetWindowThreadProcessId writes the process id into processId. Any failure returns Nothing
     ''' instead of throwing.
     ''' </summary>
-    Private Shared Function GetWordProcess(ByVal wordApp As itextWord.Application) As Process
+    Private Shared Function GetWordProcess(ByVal wordApp As Word.Application) As Process
         Try
-            Dim handle As Integer = 0
-            GetWindowThreadProcessId(wordApp.Application.Hwnd, handle)
-            Return Process.GetProcessById(handle)
+            Dim processId As Integer = 0
+            GetWindowThreadProcessId(wordApp.Application.Hwnd, processId)
+            Return Process.GetProcessById(processId)
         Catch ex As Exception
             Console.WriteLine($"Failed to get Word process: {ex.Message}")
             Return Nothing
@@ -442,14 +442,14 @@ Public Class ConverterEmail
     ''' Releases in a fixed order: document, then Word, then the process. The ByRef arguments are
     ''' set to Nothing so the caller's references are cleared too.
     ''' </summary>
-    Private Shared Sub CleanupWordObjects(ByRef doc As itextWord.Document, ByRef wordApp As itextWord.Application, ByRef wordProcess As Process)
+    Private Shared Sub CleanupWordObjects(ByRef doc As Word.Document, ByRef wordApp As Word.Application, ByRef wordProcess As Process)
         ' Clean up document
         If doc IsNot Nothing Then
             ' Close is tried up to three times, one second apart. The COM object is released even
             ' if every attempt fails.
             For i As Integer = 1 To 3
                 Try
-                    doc.Close(itextWord.WdSaveOptions.wdDoNotSaveChanges)
+                    doc.Close(Word.WdSaveOptions.wdDoNotSaveChanges)
                     Exit For
                 Catch ex As Exception
                     Console.WriteLine($"Attempt {i} to close document failed: {ex.Message}")
