@@ -748,9 +748,9 @@ Public Class EmailContentProcessor
     End Sub
 
     Public Function SearchPattern(strPattern As String, strSubject As String, strBody As String, myForm As frmPesquisaN, patterns_ref() As String, isAttachment As Boolean) As Boolean
-        Dim myRegex As New Regex("(?<=[0-9]|\s)-(?=[0-9]|\s)")
-        Dim myregex_Result As New Regex(strPattern)
-        Dim labelCheck As Boolean = False
+        Dim dashRegex As New Regex("(?<=[0-9]|\s)-(?=[0-9]|\s)")
+        Dim patternRegex As New Regex(strPattern)
+        Dim matchFound As Boolean = False
         Dim listControl As ListBox
         If patterns_ref.Contains(strPattern) Then
             listControl = myForm.lstResultsRef
@@ -762,10 +762,10 @@ Public Class EmailContentProcessor
 
         For Each input As String In inputs
             ' An e-mail without a subject gives Nothing, searched as empty text.
-            For Each regexMatch As Match In myregex_Result.Matches(If(input, ""))
-                Dim cleanedMatch As String = myRegex.Replace(regexMatch.Value, "/").Replace(" ", "").ToUpper()
+            For Each regexMatch As Match In patternRegex.Matches(If(input, ""))
+                Dim cleanedMatch As String = dashRegex.Replace(regexMatch.Value, "/").Replace(" ", "").ToUpper()
                 allMatches.Add(cleanedMatch)
-                labelCheck = True
+                matchFound = True
             Next
         Next
 
@@ -775,7 +775,7 @@ Public Class EmailContentProcessor
             UpdateUI(myForm, listControl, allMatches)
         End If
 
-        Return labelCheck
+        Return matchFound
     End Function
 
     Private Sub UpdateUI(myForm As frmPesquisaN, listControl As ListBox, matches As HashSet(Of String))

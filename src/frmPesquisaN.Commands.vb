@@ -454,7 +454,7 @@ Partial Public Class frmPesquisaN
             End If
 
             FolderTreeView.ExpandAll() ' Expand all nodes
-        Catch UnAuthTrees As UnauthorizedAccessException
+        Catch ex As UnauthorizedAccessException
             parentNode.Nodes.Add("Access Denied")
         End Try
     End Sub

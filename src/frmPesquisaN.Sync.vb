@@ -204,9 +204,9 @@ Partial Public Class frmPesquisaN
 
             ' Step 3: Extract text from the copied PDF and process it
             rdoDigitalizacao.Checked = True
-            Dim path_txt As String
+            Dim pdfText As String
             Try
-                path_txt = PDFProcessor.ExtractTextFromPDF(destinationFilePath)
+                pdfText = PDFProcessor.ExtractTextFromPDF(destinationFilePath)
             Catch ex As Exception
                 Console.WriteLine($"Erro ao extrair texto do PDF: {ex.Message}")
                 Return
@@ -233,7 +233,7 @@ Partial Public Class frmPesquisaN
             Dim emailContentProcessor As New EmailContentProcessor(Me)
 
             For Each pattern In nuipcPatterns.Concat(refPatterns)
-                emailContentProcessor.SearchPattern(pattern, Path.GetFileName(destinationFilePath), path_txt, Me, refPatterns, True)
+                emailContentProcessor.SearchPattern(pattern, Path.GetFileName(destinationFilePath), pdfText, Me, refPatterns, True)
             Next
             If lstResultsRef.Items.Count > 0 Then
                 ' Only the first match of each list is shown, in upper case.

@@ -304,7 +304,7 @@ Partial Public Class frmPesquisaN
     End Sub
 
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnPasteFromClipboard.Click
+    Private Sub BtnPasteFromClipboard_Click(sender As Object, e As EventArgs) Handles btnPasteFromClipboard.Click
 
         ' Verifica se a área de transferência possui texto
         If Clipboard.ContainsText() Then
