@@ -157,11 +157,6 @@ Public Class EmailContentProcessor
 
         isInline = isInline Or Not String.IsNullOrEmpty(part.ContentId)
 
-        ' Additional check for images that might be missing proper MIME types
-        Dim result As Boolean = If(isImage,
-                                  isInline Or (part.FileName IsNot Nothing AndAlso part.FileName.StartsWith("image", StringComparison.OrdinalIgnoreCase)),
-                                  False)
-
         ' If explicitly marked as an attachment, override inline detection
         If part.ContentDisposition?.Disposition?.Equals("attachment", StringComparison.OrdinalIgnoreCase) = True Then
             Console.WriteLine("  Debug: Explicitly marked as attachment")

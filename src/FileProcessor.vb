@@ -56,10 +56,6 @@ Public Class FileProcessor
             Next
 
             ' Mesclar ou copiar PDFs com base no checkbox
-            Dim headerData As HeaderInfo = getHeaderInfo.Invoke()
-            Dim mergedPDFFileName As String = CleanFileName(headerData.HeaderText) & ".pdf"
-            mergedPDFPath = Path.Combine(outputFolderPath, mergedPDFFileName)
-
             ' Verificar se o usuário marcou para não mesclar os PDFs
             If formInstance.chkSkipMergePDF.Checked Then
                 ' Se o checkbox estiver marcado, copiar os PDFs
