@@ -25,7 +25,7 @@ Public Class EmailContentProcessor
         End SyncLock
 
         Dim extractedTextFiles As New List(Of String)()
-        Dim savedFiles As New Dictionary(Of String, String) ' Change to track saved files
+        Dim savedFiles As New Dictionary(Of String, String)
         Dim inlineImages As New List(Of MimePart)
 
         Try

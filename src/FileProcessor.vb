@@ -346,7 +346,6 @@ Public Class FileProcessor
             Dim outputFileName As String = Path.GetFileName(outputPath)
             Dim outputDirectory As String = Path.GetDirectoryName(outputPath) & "\"
 
-            ' Corrija a sintaxe do comando QPDF
             Dim qpdfCommand As String = $"""{qpdfPath}"" --empty --pages ""{inputDirectory}*.pdf"" -- ""{outputDirectory}{outputFileName}"""
 
             ' Shell waits for QPDF to finish. Success below is judged by the output file, so a

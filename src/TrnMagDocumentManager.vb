@@ -21,7 +21,7 @@ Public Class TrnMagDocumentManager
     Private ReadOnly _tempPath As String
     Private ReadOnly _templatePath As String
 
-    ' Event declarations with proper syntax
+    ' Events
     Public Event DocumentChanged(hasChanges As Boolean)
     Public Event DocumentInitialized(success As Boolean)
     Public Event TextAdded(success As Boolean)

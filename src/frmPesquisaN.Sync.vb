@@ -167,7 +167,7 @@ Partial Public Class frmPesquisaN
             Dim file_Path As String = openFileDialog.FileName
             Dim destinationFolder As String = txtStrHeaderExport.Text
 
-            ' Step 0: Delete all files in the destinationFolder
+            ' Delete all files in the destinationFolder
             Try
                 ' Every file in the export folder is removed. If deletion fails, the failure is
                 ' only logged and processing continues.
@@ -180,7 +180,7 @@ Partial Public Class frmPesquisaN
                 Console.WriteLine($"Erro ao eliminar ficheiros na pasta temporária: {ex.Message}")
             End Try
 
-            ' Step 1: Copy the selected file to the temp folder
+            ' Copy the selected file to the temp folder
             Dim destinationFilePath As String = Path.Combine(destinationFolder, Path.GetFileName(file_Path))
             Try
                 File.Copy(file_Path, destinationFilePath, True)
@@ -190,7 +190,7 @@ Partial Public Class frmPesquisaN
                 Return
             End Try
 
-            ' Step 2: Create the 001-email.mht file in the destinationFolder
+            ' Create the 001-email.mht file in the destinationFolder
             Dim emailFilePath As String = Path.Combine(destinationFolder, "001-email.mht")
             Try
                 ' This is a stub holding only a MIME header. It is written after the cleanup,
@@ -202,7 +202,7 @@ Partial Public Class frmPesquisaN
                 Return
             End Try
 
-            ' Step 3: Extract text from the copied PDF and process it
+            ' Extract text from the copied PDF and process it
             rdoDigitalizacao.Checked = True
             Dim pdfText As String
             Try
@@ -259,7 +259,7 @@ Partial Public Class frmPesquisaN
                 Return
             End Try
 
-            ' Step 4: Display the PDF from the temp folder in WebView2Pdf
+            ' Display the PDF from the temp folder in WebView2_1
             Dim tempFile As String = Path.Combine(Path.GetTempPath(), "display_copy.pdf")
 
             Try
@@ -274,7 +274,7 @@ Partial Public Class frmPesquisaN
                 Return
             End Try
 
-            ' Display the PDF from the temp folder in WebView2Pdf
+            ' Display the PDF from the temp folder in WebView2_1
             Try
                 Await DisplayPDFInWebView2(tempFile)
                 Console.WriteLine("PDF exibido com sucesso no WebView2")

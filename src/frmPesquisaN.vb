@@ -14,7 +14,7 @@ Partial Public Class frmPesquisaN
     Public _tabName As String = ""
     Public _executeFullAfterClose As Boolean = False
     Public valueToPass As String = ""
-    Private fileProcessor As FileProcessor  ' New field in frmPesquisaN
+    Private fileProcessor As FileProcessor
 
     ' Progress UI controls
     Private progressBar As ProgressBar
